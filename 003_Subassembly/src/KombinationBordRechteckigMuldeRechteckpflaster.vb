@@ -5,7 +5,7 @@ Imports Autodesk.Civil.Settings
 Imports Autodesk.AutoCAD.Geometry
 
 Public Class KombinationBordRechteckigMuldeRechteckpflaster
-    Inherits Autodesk.Civil.Runtime.SATemplate
+    Inherits SATemplate
 
     '#####################################################################################################################
     '#####################################################################################################################

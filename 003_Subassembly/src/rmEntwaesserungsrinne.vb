@@ -225,6 +225,8 @@ Public Class rmEntwaesserungsrinne
                 ' the trough is at least 0.001 thick.
                 If rinnenbreiteInnen > rinnenbreiteAussen - 0.002 Then rinnenbreiteInnen = rinnenbreiteAussen - 0.002
 
+                If rinnentiefe = 0 Then rinnentiefe = rinnentiefeDefault
+                If rinnentiefe < 0 Then rinnentiefe = -rinnentiefe
                 If hoeheAbdeckung = 0 Then hoeheAbdeckung = hoeheAbdeckungDefault
                 If hoeheAbdeckung < 0 Then hoeheAbdeckung = -hoeheAbdeckung
                 ' The limit reduces to rinnentiefe - rinnenbreiteInnen / 2 - 0.001, which is the
@@ -232,8 +234,6 @@ Public Class rmEntwaesserungsrinne
                 ' so the cover height 0.05 stays.
                 If hoeheAbdeckung > rinnenhoehe - (rinnenhoehe - rinnentiefe) - rinnenbreiteInnen * 0.5 - 0.001 Then hoeheAbdeckung = rinnenhoehe - (rinnenhoehe - rinnentiefe) - rinnenbreiteInnen * 0.5 - 0.001
 
-                If rinnentiefe = 0 Then rinnentiefe = rinnentiefeDefault
-                If rinnentiefe < 0 Then rinnentiefe = -rinnentiefe
                 ' Keeps the trough bottom at -rinnentiefe at least 0.001 above the channel bottom
                 ' at -rinnenhoehe.
                 If rinnentiefe > rinnenhoehe - 0.001 Then rinnentiefe = rinnenhoehe - 0.001

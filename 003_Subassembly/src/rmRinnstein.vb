@@ -451,7 +451,6 @@ Public Class rmRinnstein
             pDblRs.Access = ParamAccessType.Output
             pDblRs.DisplayName = "2221"
         End If
-        pDbl.Add("querneigungRinnstein", querneigungRinnsteinDefault)
 
         pLong.Add("rsUeberhoehungsneigungVerwenden", rsUeberhoehungsneigungVerwendenDefault)
 

@@ -222,7 +222,7 @@ Inherits SATemplate
         ' run first.
         If rinnenhoehe = 0 Then rinnenhoehe = rinnenhoeheDefault
         If rinnenhoehe < 0 Then rinnenhoehe = -rinnenhoehe
-        If rinnentiefe < 0 Then rinnentiefe = rinnentiefeDefault
+        If rinnentiefe <= 0 Then rinnentiefe = rinnentiefeDefault
         ' Keeps the hollow's bottom at least 1 mm above the channel base.
         If rinnentiefe > rinnenhoehe - 0.001 Then rinnentiefe = rinnenhoehe - 0.001
 

@@ -550,8 +550,8 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         'Shape 2: Unterbeton
         LinkU(0) = links.Add(Pkt(14), Pkt(15), "")
         For index = 1 To 4
-            ' LinkU 1 to 4 get l9 to l12, passed to Add and again through AddCodeToLink.
-            LinkU(index) = links.Add(Pkt(index + 14), Pkt(index + 15), stringParams.Value("l" & (index + 8).ToString))
+            ' LinkU 1 to 4 get l9 to l12 through AddCodeToLink.
+            LinkU(index) = links.Add(Pkt(index + 14), Pkt(index + 15), "")
             Utilities.AddCodeToLink(links, LinkU(index).Index, codes(index + 7))
         Next
         LinkU(5) = links.Add(Pkt(19), Pkt(14), "")

@@ -1,7 +1,7 @@
 Imports Autodesk.Civil.Runtime
 Imports Xunit
 
-Public Class rmRinnsteinTests
+Public Class RmRinnsteinTests
 
     <Fact>
     Public Sub DrawsOneFlatStoneOnItsBeddingFromDefaults()

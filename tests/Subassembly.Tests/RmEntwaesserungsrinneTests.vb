@@ -1,6 +1,6 @@
 Imports Xunit
 
-Public Class rmEntwaesserungsrinneTests
+Public Class RmEntwaesserungsrinneTests
 
     ' Points are added as p(0)..p(6), p(9), p(8), p(7), p(10)..p(20): p(7) is Points(9), p(9) Points(7).
 

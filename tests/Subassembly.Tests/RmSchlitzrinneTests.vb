@@ -1,6 +1,6 @@
 Imports Xunit
 
-Public Class rmSchlitzrinneTests
+Public Class RmSchlitzrinneTests
 
     ' Points are added as p(0)..p(21), p(24), p(23), p(22): p(22) is Points(24), p(24) Points(22).
 

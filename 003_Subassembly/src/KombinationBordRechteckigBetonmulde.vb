@@ -212,6 +212,8 @@ Public Class KombinationBordRechteckigBetonmulde
         If Bmh >= Hb0 Then Bmh = Hb0 - 0.001
         If Ka = 0 Then Ka = bordbreiteDefault
         If Ka < 0 Then Ka = -Ka
+        If Hm = 0 Then Hm = dickeUnterbetonDefault
+        If Hm < 0 Then Hm = -Hm
         If Du = 0 Then Du = muldenhoeheDefault
         If Du < 0 Then Du = -Du
         ' Keeps the gutter underside -Du above the base bottom at Bmh - Hb0 - Hm. With the
@@ -232,8 +234,6 @@ Public Class KombinationBordRechteckigBetonmulde
         ' collapsed bottom.
         If WmS > WmH * 0.5 Then WmS = WmH * 0.5
 
-        If Hm = 0 Then Hm = dickeUnterbetonDefault
-        If Hm < 0 Then Hm = -Hm
         If Br = 0 Then Br = breiteRueckenstuetzeDefault
         If Br < 0 Then Br = -Br
         If Va = 0 Then Va = versatzRueckenstuetzeDefault

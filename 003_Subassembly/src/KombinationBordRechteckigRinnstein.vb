@@ -236,6 +236,8 @@ Public Class KombinationBordRechteckigRinnstein
         If anzahlRinnsteine < 0 Then anzahlRinnsteine = -anzahlRinnsteine
         If anzahlRinnsteine = 0 Then anzahlRinnsteine = anzahlRinnsteineDefault
 
+        If dickeUnterbeton = 0 Then dickeUnterbeton = dickeUnterbetonDefault
+        If dickeUnterbeton < 0 Then dickeUnterbeton = -dickeUnterbeton
         If rinnsteinhoehe = 0 Then rinnsteinhoehe = rinnsteinhoeheDefault
         If rinnsteinhoehe < 0 Then rinnsteinhoehe = -rinnsteinhoehe
         ' Caps the stone height at the depth from the gutter surface to the bedding underside.
@@ -243,9 +245,6 @@ Public Class KombinationBordRechteckigRinnstein
         If rinnsteinhoehe > bordhoehe + dickeUnterbeton - auftrittshoehe Then rinnsteinhoehe = bordhoehe + dickeUnterbeton - auftrittshoehe
         If rinnsteinbreite = 0 Then rinnsteinbreite = rinnsteinbreiteDefault
         If rinnsteinbreite < 0 Then rinnsteinbreite = -rinnsteinbreite
-
-        If dickeUnterbeton = 0 Then dickeUnterbeton = dickeUnterbetonDefault
-        If dickeUnterbeton < 0 Then dickeUnterbeton = -dickeUnterbeton
 
         If breiteRueckenstuetze = 0 Then breiteRueckenstuetze = rinnsteinbreiteDefault
         If breiteRueckenstuetze < 0 Then breiteRueckenstuetze = -breiteRueckenstuetze

@@ -240,6 +240,10 @@ Public Class KombinationBordFaseBetonmulde
     If breiteFase < 0 Then breiteFase = -breiteFase
     If breiteFase >= bordbreite Then breiteFase = bordbreite - 0.001
 
+    'default for dickeUnterbeton
+    If dickeUnterbeton = 0 Then dickeUnterbeton = dickeUnterbetonDefault
+    If dickeUnterbeton < 0 Then dickeUnterbeton = -dickeUnterbeton
+
     'default for muldenhoehe
     If muldenhoehe = 0 Then muldenhoehe = muldenhoeheDefault
     If muldenhoehe < 0 Then muldenhoehe = -muldenhoehe
@@ -263,10 +267,6 @@ Public Class KombinationBordFaseBetonmulde
     If seitenbreite < 0 Then seitenbreite = -seitenbreite
     ' The dip width muldenbreite - 2 * seitenbreite can never be negative.
     If seitenbreite > muldenbreite * 0.5 Then seitenbreite = muldenbreite * 0.5
-
-    'default for dickeUnterbeton
-    If dickeUnterbeton = 0 Then dickeUnterbeton = dickeUnterbetonDefault
-    If dickeUnterbeton < 0 Then dickeUnterbeton = -dickeUnterbeton
 
     'default for breiteRueckenstuetze
     If breiteRueckenstuetze = 0 Then breiteRueckenstuetze = breiteRueckenstuetzeDefault

@@ -173,6 +173,8 @@ Public Class KombinationBordFaseRinnstein
         ' n sizes the point and link arrays. A zero count falls back to 3.
         If anzahlRinnsteine < 0 Then : anzahlRinnsteine = -anzahlRinnsteine : End If
         If anzahlRinnsteine = 0 Then : anzahlRinnsteine = 3 : End If
+        If dickeUnterbeton = 0 Then : dickeUnterbeton = dickeUnterbetonDefault : End If
+        If dickeUnterbeton < 0 Then : dickeUnterbeton = -dickeUnterbeton : End If
         If rinnsteinhoehe = 0 Then : rinnsteinhoehe = rinnsteinhoeheDefault : End If
         If rinnsteinhoehe < 0 Then : rinnsteinhoehe = -rinnsteinhoehe : End If
         ' Caps the gutter stone height at bordhoehe + dickeUnterbeton - auftrittshoehe, which is
@@ -180,8 +182,6 @@ Public Class KombinationBordFaseRinnstein
         If rinnsteinhoehe > bordhoehe + dickeUnterbeton - auftrittshoehe Then : rinnsteinhoehe = bordhoehe + dickeUnterbeton - auftrittshoehe : End If
         If rinnsteinbreite = 0 Then : rinnsteinbreite = rinnsteinbreiteDefault : End If
         If rinnsteinbreite < 0 Then : rinnsteinbreite = -rinnsteinbreite : End If
-        If dickeUnterbeton = 0 Then : dickeUnterbeton = dickeUnterbetonDefault : End If
-        If dickeUnterbeton < 0 Then : dickeUnterbeton = -dickeUnterbeton : End If
 
         If breiteRueckenstuetze = 0 Then : breiteRueckenstuetze = breiteRueckenstuetzeDefault : End If
         If breiteRueckenstuetze < 0 Then : breiteRueckenstuetze = -breiteRueckenstuetze : End If

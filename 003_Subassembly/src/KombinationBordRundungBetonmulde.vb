@@ -58,7 +58,7 @@ Public Class KombinationBordRundungBetonmulde
                 Case 0
                     paramsString.Add("l" & (i + 1).ToString, "OK_Bordstein,Planung")
                 Case 4
-                    paramsString.Add("l5", "OK_Fertigteilmulde,Planung")
+                    paramsString.Add("l" & (i + 1).ToString, "OK_Fertigteilmulde,Planung")
                 Case Else
                     paramsString.Add("l" & (i + 1).ToString, "NONE")
             End Select
@@ -552,7 +552,7 @@ Public Class KombinationBordRundungBetonmulde
                 Case 0
                     paramsString.Add("l" & (i + 1).ToString, "OK_Bordstein,Planung")
                 Case 4
-                    paramsString.Add("l5", "OK_Mulde,Planung")
+                    paramsString.Add("l" & (i + 1).ToString, "OK_Mulde,Planung")
                 Case Else
                     paramsString.Add("l" & (i + 1).ToString, "NONE")
             End Select

@@ -471,9 +471,9 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
             Next i
 
 
-            ' The width is the absolute offset of point 3n+4, a rounding point, measured from the
+            ' The width is the absolute offset of point 3n+1, the kerb face, measured from the
             ' origin set by the shift above. It is written back as output on every draw.
-            Dim gesamtbreite As Double = Math.Abs(points(3 * anzahlPflastersteine + 4).Offset)
+            Dim gesamtbreite As Double = Math.Abs(points(3 * anzahlPflastersteine + 1).Offset)
             Dim paramGesamtbreite As ParamDouble = .ParamsDouble.Add("gesamtbreite", gesamtbreite)
             If Not paramGesamtbreite Is Nothing Then
                 paramGesamtbreite.Access = ParamAccessType.Output

@@ -405,7 +405,7 @@ Public Class KombinationBordRundungRinnstein
         points1(2 * anzahlRinnsteine + 15) = points.Add(x1, y1, "")
 
         x1 = points1(2 * anzahlRinnsteine + 10).Offset
-        y1 = points1(2 * anzahlRinnsteine + 10).Elevation + auftrittshoehe - versatzRueckenstuetze
+        y1 = points1(2 * anzahlRinnsteine + 3).Elevation + auftrittshoehe - versatzRueckenstuetze
         points1(2 * anzahlRinnsteine + 16) = points.Add(x1, y1, "")
 
         For i As Byte = 0 To 3

@@ -444,7 +444,7 @@ Public Class KombinationBordFaseMuldeRechteckpflaster
         Next q
 
         'Set the output parameter value
-        Dim gesamtbreite As Double = Math.Abs(ptvla(3 * anzahlPflastersteine + 4).Offset)
+        Dim gesamtbreite As Double = Math.Abs(ptvla(3 * anzahlPflastersteine + 1).Offset)
         Dim oParam As ParamDouble = ParamsDouble.Add("gesamtbreite", gesamtbreite)
         If Not oParam Is Nothing Then
             oParam.Access = Autodesk.Civil.Runtime.ParamAccessType.Output

@@ -242,6 +242,12 @@ Public Class KombinationBordRundungBetonmulde
             verkehrshoehe = bordhoehe
         End If
 
+        If dickeUnterbeton = 0 Then
+            dickeUnterbeton = dickeUnterbetonDefault
+        End If
+        If dickeUnterbeton < 0 Then
+            dickeUnterbeton = -dickeUnterbeton
+        End If
         If muldenhoehe = 0 Then
             muldenhoehe = 0.15
         End If
@@ -281,12 +287,6 @@ Public Class KombinationBordRundungBetonmulde
         ' seitenbreite positive; the flat and parabola branches divide by it.
         If seitenbreite >= muldenbreite * 0.5 Then
             seitenbreite = muldenbreite * 0.5 - 0.001
-        End If
-        If dickeUnterbeton = 0 Then
-            dickeUnterbeton = dickeUnterbetonDefault
-        End If
-        If dickeUnterbeton < 0 Then
-            dickeUnterbeton = -dickeUnterbeton
         End If
         If breiteRueckenstuetze = 0 Then
             breiteRueckenstuetze = breiteRueckenstuetzeDefault

@@ -259,14 +259,13 @@ Public Class KombinationBordRundungRinnstein
         If (auftrittshoehe > bordhoehe) Then auftrittshoehe = bordhoehe
         If (anzahlRinnsteine < 0) Then anzahlRinnsteine = -anzahlRinnsteine
         If (anzahlRinnsteine = 0) Then anzahlRinnsteine = anzahlRinnsteineDefault
+        If (dickeUnterbeton = 0.0) Then dickeUnterbeton = dickeUnterbetonDefault
+        If (dickeUnterbeton < 0.0) Then dickeUnterbeton = -dickeUnterbeton
         If (rinnsteinhoehe = 0.0) Then rinnsteinhoehe = rinnsteinhoeheDefault
         If (rinnsteinhoehe < 0.0) Then rinnsteinhoehe = -rinnsteinhoehe
         If (rinnsteinhoehe > bordhoehe + dickeUnterbeton - auftrittshoehe) Then rinnsteinhoehe = bordhoehe + dickeUnterbeton - auftrittshoehe
         If (rinnsteinbreite = 0.0) Then rinnsteinbreite = rinnsteinbreiteDefault
         If (rinnsteinbreite < 0.0) Then rinnsteinbreite = -rinnsteinbreite
-
-        If (dickeUnterbeton = 0.0) Then dickeUnterbeton = dickeUnterbetonDefault
-        If (dickeUnterbeton < 0.0) Then dickeUnterbeton = -dickeUnterbeton
 
         If (breiteRueckenstuetze = 0.0) Then breiteRueckenstuetze = breiteRueckenstuetzeDefault
         If (breiteRueckenstuetze < 0.0) Then breiteRueckenstuetze = -breiteRueckenstuetze

@@ -31,9 +31,9 @@ Public Class KombinationBordFaseMuldeRechteckpflasterTests
         AssertPoint(front + 0.25, -0.38 - 0.025 * (front + 0.25), state.Points(24))
         AssertPoint(front + 0.25, -0.02, state.Points(25))
         AssertPoint(front + 0.15, 0.01, state.Points(26))
-        ' gesamtbreite is the curb's back after Draw.
+        ' gesamtbreite is the gutter's width up to the curb face after Draw.
         Dim gesamtbreite = state.ParamsDouble.Single(Function(p) p.Key = "gesamtbreite")
-        Assert.Equal(front + 0.15, gesamtbreite.Value, 9)
+        Assert.Equal(front, gesamtbreite.Value, 9)
         Assert.Equal(ParamAccessType.Output, gesamtbreite.Access)
         Assert.Equal({"OK_Bordstein", "Planung"}, state.Links(21).Codes)
         Assert.Same(state.Points(17), state.Links(21).Points(1))
@@ -67,7 +67,7 @@ Public Class KombinationBordFaseMuldeRechteckpflasterTests
         AssertPoint(-0.378885, -0.044721, state.Points(3))
         AssertPoint(0, -0.044721, state.Points(6))
         AssertPoint(-0.408885, 0.12, state.Points(8))
-        Assert.Equal(0.528885, state.ParamsDouble.Value("gesamtbreite"), 6)
+        Assert.Equal(0.378885, state.ParamsDouble.Value("gesamtbreite"), 6)
     End Sub
 
     <Fact>

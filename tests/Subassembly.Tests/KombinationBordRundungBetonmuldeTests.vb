@@ -72,6 +72,11 @@ Public Class KombinationBordRundungBetonmuldeTests
         state = Corridor.Draw(New KombinationBordRundungBetonmulde(), "auftrittshoehe=0.5")
         AssertPoint(0.4, 0, state.Points(18))
         AssertPoint(0.43, 0.3, state.Points(12))
+
+        ' dickeUnterbeton -0.2 counts by its size before it limits muldenhoehe 0.5 to
+        ' 0.3 + 0.2 - 0.03 - 0.001 = 0.469.
+        state = Corridor.Draw(New KombinationBordRundungBetonmulde(), "dickeUnterbeton=-0.2", "muldenhoehe=0.5")
+        AssertPoint(0, -0.469, state.Points(9))
     End Sub
 
     <Fact>

@@ -97,6 +97,11 @@ Public Class KombinationBordRundungRinnsteinTests
         AssertPoint(0.3, 0, state.Points(18))
         AssertPoint(0, -0.2, state.Points(19))
         AssertPoint(0.45, 0.19, state.Points(22))
+
+        ' dickeUnterbeton -0.2 counts by its size before it caps rinnsteinHoehe 0.3 at
+        ' 0.3 + 0.2 - 0.03, so the stones keep their 0.3.
+        state = Corridor.Draw(New KombinationBordRundungRinnstein(), "dickeUnterbeton=-0.2", "rinnsteinHoehe=0.3")
+        AssertPoint(0.3, -0.3, state.Points(8))
     End Sub
 
 End Class

@@ -6,7 +6,7 @@ using System.Collections.Generic;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public enum OpenMode { ForRead = 0, ForWrite = 1, ForNotify = 2 }
+    public enum OpenMode { ForRead = 0, ForWrite = 1 }
 
     public class DBObject
     {
@@ -18,7 +18,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         readonly DBObject target;
         internal ObjectId(DBObject target) { this.target = target; }
-        public bool IsNull => target == null;
 
         public DBObject GetObject(OpenMode mode)
         {

@@ -10,7 +10,7 @@ namespace Autodesk.Civil.Runtime
 {
     public enum CorridorError { None = 0 }
 
-    public enum CorridorErrorLevel { None = 0, Informational = 1, AsWarning = 2, Severe = 3 }
+    public enum CorridorErrorLevel { Severe = 3 }
 
     public enum ParamAccessType { Input, Output, ReadOnly }
 

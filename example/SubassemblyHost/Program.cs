@@ -39,29 +39,38 @@ namespace SubassemblyHost
             int exitCode = 0;
             foreach (string arg in args.Skip(2))
             {
-                int equals = arg.IndexOf('=');
-                string name = equals < 0 ? arg : arg.Substring(0, equals);
-                string value = equals < 0 ? "" : arg.Substring(equals + 1);
-                SuperelevationCrossSegmentType segmentType;
-                if (Enum.TryParse(name, out segmentType))
-                    ((Alignment)state.CurrentAlignmentId.GetObject(OpenMode.ForWrite)).SetCrossSlope(segmentType, double.Parse(value, Invariant));
-                else if (state.ParamsLong.Contains(name))
-                    state.ParamsLong.Add(name, int.Parse(value, Invariant));
-                else if (state.ParamsDouble.Contains(name))
-                    state.ParamsDouble.Add(name, double.Parse(value, Invariant));
-                else if (state.ParamsString.Contains(name))
-                    state.ParamsString.Add(name, value);
-                else
-                {
-                    Console.Error.WriteLine("unknown parameter: " + name);
-                    exitCode = 1;
-                }
+                if (Set(state, arg)) continue;
+                Console.Error.WriteLine("unknown parameter: " + arg.Split('=')[0]);
+                exitCode = 1;
             }
             if (exitCode != 0) return exitCode;
 
             Call(subassembly, "Draw");
             Print(state);
             return 0;
+        }
+
+        /// <summary>
+        /// Sets one "name=value" on the parameter of that name, or, where the name is a
+        /// SuperelevationCrossSegmentType, that cross slope on the alignment; false for an unknown name.
+        /// </summary>
+        public static bool Set(CorridorState state, string arg)
+        {
+            int equals = arg.IndexOf('=');
+            string name = equals < 0 ? arg : arg.Substring(0, equals);
+            string value = equals < 0 ? "" : arg.Substring(equals + 1);
+            SuperelevationCrossSegmentType segmentType;
+            if (Enum.TryParse(name, out segmentType))
+                ((Alignment)state.CurrentAlignmentId.GetObject(OpenMode.ForWrite)).SetCrossSlope(segmentType, double.Parse(value, Invariant));
+            else if (state.ParamsLong.Contains(name))
+                state.ParamsLong.Add(name, int.Parse(value, Invariant));
+            else if (state.ParamsDouble.Contains(name))
+                state.ParamsDouble.Add(name, double.Parse(value, Invariant));
+            else if (state.ParamsString.Contains(name))
+                state.ParamsString.Add(name, value);
+            else
+                return false;
+            return true;
         }
 
         static void Call(object subassembly, string method)

@@ -54,14 +54,14 @@ Public Class BordKasslerSonderbordTests
             Dim lastX = 0.0
             For Each i In {1, 3, 4, 5, 6, 2}
                 Dim p = state.Points(i)
-                Assert.Equal(0.075, Math.Sqrt((p.Offset - 0.04) ^ 2 + (p.Elevation - 0.075) ^ 2), 6)
+                Assert.Equal(0.075, Distance(0.04, 0.075, p), 6)
                 Assert.True(p.Offset >= lastX)
                 lastX = p.Offset
             Next
             ' Pkt 7 to 12 lie on the upper arc about (0.15, top - 0.015).
             For i = 7 To 12
                 Dim p = state.Points(i)
-                Assert.Equal(0.015, Math.Sqrt((p.Offset - 0.15) ^ 2 + (p.Elevation - top + 0.015) ^ 2), 6)
+                Assert.Equal(0.015, Distance(0.15, top - 0.015, p), 6)
                 Assert.True(p.Offset >= lastX)
                 lastX = p.Offset
             Next

@@ -1,5 +1,3 @@
-Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.Civil
 Imports Autodesk.Civil.ApplicationServices
 Imports Autodesk.Civil.DatabaseServices
 Imports Autodesk.Civil.Runtime
@@ -11,7 +9,7 @@ Imports Xunit
 ''' <summary>
 ''' Does the host's part as Civil 3D does: a fresh corridor state, the three registering calls,
 ''' the user's values ("name=value", or "SegmentType=slope" for a superelevation cross slope of
-''' the alignment), then Draw.
+''' the alignment, set as the example host sets them), then Draw.
 ''' </summary>
 Public Module Corridor
 
@@ -22,27 +20,25 @@ Public Module Corridor
         subassembly.GetInputParameters()
         subassembly.GetOutputParameters()
         For Each setting As String In settings
-            Dim name As String = setting.Split("="c)(0)
-            Dim value As String = setting.Substring(name.Length + 1)
-            Dim segmentType As SuperelevationCrossSegmentType
-            If [Enum].TryParse(name, segmentType) Then
-                CType(state.CurrentAlignmentId.GetObject(OpenMode.ForWrite), Alignment).SetCrossSlope(segmentType, Number(value))
-            ElseIf state.ParamsLong.Contains(name) Then
-                state.ParamsLong.Add(name, CInt(Number(value)))
-            ElseIf state.ParamsDouble.Contains(name) Then
-                state.ParamsDouble.Add(name, Number(value))
-            ElseIf state.ParamsString.Contains(name) Then
-                state.ParamsString.Add(name, value)
-            Else
-                Throw New ArgumentException("unknown parameter " & name)
-            End If
+            If Not SubassemblyHost.Program.Set(state, setting) Then Throw New ArgumentException("unknown parameter " & setting)
         Next
         subassembly.Draw()
         Return state
     End Function
 
-    Private Function Number(ByVal text As String) As Double
-        Return Double.Parse(text, Globalization.CultureInfo.InvariantCulture)
+    ''' <summary>The straight distance between two points.</summary>
+    Public Function Distance(ByVal a As Point, ByVal b As Point) As Double
+        Return Math.Sqrt((a.Offset - b.Offset) ^ 2 + (a.Elevation - b.Elevation) ^ 2)
+    End Function
+
+    ''' <summary>The distance of a point from (offset, elevation).</summary>
+    Public Function Distance(ByVal offset As Double, ByVal elevation As Double, ByVal point As Point) As Double
+        Return Math.Sqrt((point.Offset - offset) ^ 2 + (point.Elevation - elevation) ^ 2)
+    End Function
+
+    ''' <summary>The indices of a shape's links, in order.</summary>
+    Public Function LinkIndices(ByVal shape As Shape) As Integer()
+        Return shape.Links.Select(Function(link) link.Index).ToArray()
     End Function
 
     ''' <summary>Checks a point's offset and elevation to a tenth of a millimetre.</summary>

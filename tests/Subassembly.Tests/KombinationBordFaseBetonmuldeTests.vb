@@ -42,7 +42,7 @@ Public Class KombinationBordFaseBetonmuldeTests
         Dim my As Double = 0.17 ^ 2 / 0.06 - 0.015
         For i As Integer = 1 To 6
             Dim p = state.Points(i)
-            Assert.Equal(my + 0.03, Math.Sqrt((p.Offset - 0.2) ^ 2 + (p.Elevation - my) ^ 2), 6)
+            Assert.Equal(my + 0.03, Distance(0.2, my, p), 6)
             Assert.True(p.Elevation < 0)
         Next
         Assert.Equal(state.Points(3).Elevation, state.Points(4).Elevation, 9)

@@ -4,10 +4,6 @@ Imports Xunit
 
 Public Class KombinationBordFaseMuldeRechteckpflasterTests
 
-    Private Shared Function Distance(ByVal a As Point, ByVal b As Point) As Double
-        Return Math.Sqrt((a.Offset - b.Offset) ^ 2 + (a.Elevation - b.Elevation) ^ 2)
-    End Function
-
     <Fact>
     Public Sub DrawsFiveStonesOnAnArcCurbAndBaseFromDefaults()
         Dim state = Corridor.Draw(New KombinationBordFaseMuldeRechteckpflaster())

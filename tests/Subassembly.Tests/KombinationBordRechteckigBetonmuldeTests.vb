@@ -26,7 +26,7 @@ Public Class KombinationBordRechteckigBetonmuldeTests
         Dim centre As Double = 0.0289 / 0.06 - 0.015
         For i = 1 To 6
             Dim p = state.Points(i)
-            Assert.Equal(centre + 0.03, Math.Sqrt((p.Offset - 0.2) ^ 2 + (p.Elevation - centre) ^ 2), 6)
+            Assert.Equal(centre + 0.03, Distance(0.2, centre, p), 6)
             Assert.InRange(p.Elevation, -0.03, 0)
         Next
         Assert.Equal({"OK_Fertigteilmulde", "Planung"}, state.Links(0).Codes)

@@ -8,10 +8,6 @@ Public Class KombinationBordRechteckigMuldeRechteckpflasterTests
         Return state.ParamsDouble.Single(Function(p) p.Key = "gesamtbreite")
     End Function
 
-    Private Shared Function Distance(ByVal a As Point, ByVal b As Point) As Double
-        Return Math.Sqrt((a.Offset - b.Offset) ^ 2 + (a.Elevation - b.Elevation) ^ 2)
-    End Function
-
     <Fact>
     Public Sub DrawsFiveStonesCurbAndBaseFromDefaults()
         Dim state = Corridor.Draw(New KombinationBordRechteckigMuldeRechteckpflaster())

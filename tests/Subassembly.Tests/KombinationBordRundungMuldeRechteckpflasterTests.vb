@@ -4,10 +4,6 @@ Imports Xunit
 
 Public Class KombinationBordRundungMuldeRechteckpflasterTests
 
-    Private Shared Function Chord(ByVal a As Point, ByVal b As Point) As Double
-        Return Math.Sqrt((a.Offset - b.Offset) ^ 2 + (a.Elevation - b.Elevation) ^ 2)
-    End Function
-
     <Fact>
     Public Sub DrawsPavedArcKerbAndBaseFromDefaults()
         Dim state = Corridor.Draw(New KombinationBordRundungMuldeRechteckpflaster())
@@ -20,7 +16,7 @@ Public Class KombinationBordRundungMuldeRechteckpflasterTests
         Assert.Equal(0, state.Points(0).Elevation, 6)
         Assert.Equal(0, state.Points(5).Elevation, 6)
         For i = 1 To 5
-            Assert.Equal(0.1, Chord(state.Points(i - 1), state.Points(i)), 6)
+            Assert.Equal(0.1, Distance(state.Points(i - 1), state.Points(i)), 6)
         Next
         Assert.Equal(0, state.Points(15).Offset, 6)
         ' Kerb face through the bottom corner under point 0 (n + 1).
@@ -73,7 +69,7 @@ Public Class KombinationBordRundungMuldeRechteckpflasterTests
         Assert.Equal(25, state.Points.Count)
         Assert.Equal(29, state.Links.Count)
         Assert.Equal(5, state.Shapes.Count)
-        Assert.Equal(0.2, Chord(state.Points(0), state.Points(1)), 6)
+        Assert.Equal(0.2, Distance(state.Points(0), state.Points(1)), 6)
         Assert.Equal(0, state.Points(9).Offset, 6)
 
         ' One stone becomes five; depth 0 takes the default 0.03 (same arc as the defaults);

@@ -3,10 +3,6 @@ Imports Xunit
 
 Public Class RmBetonmuldeTests
 
-    Private Shared Function Distance(ByVal offset As Double, ByVal elevation As Double, ByVal point As Point) As Double
-        Return Math.Sqrt((point.Offset - offset) ^ 2 + (point.Elevation - elevation) ^ 2)
-    End Function
-
     <Fact>
     Public Sub DrawsCircularTroughAndBaseFromDefaults()
         Dim state = Corridor.Draw(New rmBetonmulde())

@@ -3,10 +3,6 @@ Imports Xunit
 
 Public Class RmPflastermuldeFormsteineTests
 
-    Private Shared Function LinkIndices(ByVal shape As Shape) As Integer()
-        Return shape.Links.Select(Function(link) link.Index).ToArray()
-    End Function
-
     <Fact>
     Public Sub DrawsThreeStonesOnABedFromDefaults()
         Dim state = Corridor.Draw(New rmPflastermuldeFormsteine())

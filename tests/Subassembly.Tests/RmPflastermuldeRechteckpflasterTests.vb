@@ -11,14 +11,6 @@ Public Class RmPflastermuldeRechteckpflasterTests
     ' that stone rises 0.03 over HalfChord, so its corner lies 0.1 * 0.03 / 0.1 inside.
     Private Shared ReadOnly TwoStoneWidth As Double = 2 * HalfChord + 0.06
 
-    Private Shared Function Distance(ByVal a As Point, ByVal b As Point) As Double
-        Return Math.Sqrt((a.Offset - b.Offset) ^ 2 + (a.Elevation - b.Elevation) ^ 2)
-    End Function
-
-    Private Shared Function LinkIndices(ByVal shape As Shape) As Integer()
-        Return shape.Links.Select(Function(link) link.Index).ToArray()
-    End Function
-
     <Fact>
     Public Sub DrawsTwoStonesAlongTheArcAndReportsTheWidth()
         Dim state = Corridor.Draw(New rmPflastermuldeRechteckpflaster(), "anzahlPflastersteine=2")

@@ -252,7 +252,7 @@ Public Class KombinationBordFaseRinnstein
         ' measured square to them: 0.1 at slope -0.025 gives about 0.10003. The bottom row is the
         ' top row lowered by this amount.
         rechteckBeginReferenzlinie = -rinnsteinhoehe * Sqrt(1 + querneigungRinnstein ^ 2)
-        ry = rechteckBeginReferenzlinie
+        ry = querneigungRinnstein * seitenfaktor * rx + rechteckBeginReferenzlinie
         nullPunkt(1) = p0.Add(rx, ry, "")
         Utilities.AddCodeToPoint(p0, nullPunkt(1).Index, pnts(7))
         For i As Long = 1 To anzahlRinnsteine

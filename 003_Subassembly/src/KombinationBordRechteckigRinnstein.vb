@@ -300,7 +300,7 @@ Public Class KombinationBordRechteckigRinnstein
         ' Example: 0.1 gives ≈ 0.10003.
         Dim horizontalDistanceBetweenRinnstein As Double = -rinnsteinhoehe * Math.Sqrt(1 + querneigungRinnstein ^ 2)
 
-        lastElevation = horizontalDistanceBetweenRinnstein
+        lastElevation = querneigungRinnstein * i * lastOffset + horizontalDistanceBetweenRinnstein
         points(1) = pointCollection.Add(lastOffset, lastElevation, "")
         Utilities.AddCodeToPoint(pointCollection, points(1).Index, pointLinksDefaultName(7))
 

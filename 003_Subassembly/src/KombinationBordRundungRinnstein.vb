@@ -327,7 +327,7 @@ Public Class KombinationBordRundungRinnstein
         ' slope and is rinnsteinhoehe long. Example: slope -0.04 and height 0.1 give
         ' sqrt(1.0016)≈1.0008, y2≈-0.10008 and a top corner about 0.0040 outward.
         y2 = -rinnsteinhoehe * Math.Sqrt(1.0 + querneigungRinnstein ^ 2)
-        y1 = y2
+        y1 = querneigungRinnstein * richtung * x1 + y2
         points1(1) = points.Add(x1, y1, "")
         Utilities.AddCodeToPoint(points, points1(1).Index, codePointsValues(7))
         For i = 1 To anzahlRinnsteine

@@ -271,7 +271,7 @@ Public Class rmRinnstein
         ' Vertical offset between two parallel lines that are h apart perpendicular to the slope.
         ' Example: h=0.1, q=0.04 gives -0.10008.
         Dim p10y As Double = -rinnsteinHoehe * Math.Sqrt(1 + querneigungRinnstein ^ 2)
-        z = p10y
+        z = querneigungRinnstein * m * x + p10y
 
         ptx(1) = x
         pty(1) = z

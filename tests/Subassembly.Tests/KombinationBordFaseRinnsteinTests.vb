@@ -52,6 +52,8 @@ Public Class KombinationBordFaseRinnsteinTests
         state = Corridor.Draw(New KombinationBordFaseRinnstein(), "Side=1", "querneigungRinnstein=0.04")
         AssertPoint(0, 0, state.Points(1))
         AssertPoint(-0.0999201, 0.0039968, state.Points(2))
+        ' The first bottom corner lies 0.1 square to the slope below the origin: (-0.004 / k, -0.1 / k).
+        AssertPoint(-0.0039968, -0.0999201, state.Points(5))
         AssertPoint(-0.303757, -0.0879297, state.Points(8))
         AssertPoint(-0.303757, 0.0121503, state.Points(9))
         AssertPoint(-0.333757, 0.1321503, state.Points(11))

@@ -53,6 +53,8 @@ Public Class KombinationBordRechteckigRinnsteinTests
         state = Corridor.Draw(New KombinationBordRechteckigRinnstein(), "Side=1", "querneigungRinnstein=0.04")
         AssertPoint(0, 0, state.Points(1))
         AssertPoint(-0.3 / k, 0.012 / k, state.Points(4))
+        ' The first bottom corner lies 0.1 square to the slope below the origin.
+        AssertPoint(-0.004 / k, -0.1 / k, state.Points(5))
         AssertPoint(-0.304 / k, 0.04 * 0.304 / k - 0.1 * k, state.Points(8))
         AssertPoint(-0.304 / k, 0.04 * 0.304 / k, state.Points(9))
         AssertPoint(-0.304 / k - 0.15, 0.04 * 0.304 / k + 0.12, state.Points(11))

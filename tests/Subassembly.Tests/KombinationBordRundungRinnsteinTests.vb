@@ -79,6 +79,8 @@ Public Class KombinationBordRundungRinnsteinTests
         ' above the last bottom corner, on the gutter surface line.
         state = Corridor.Draw(New KombinationBordRundungRinnstein(), "Side=1", "querneigungRinnstein=0.05")
         AssertPoint(-0.299626, 0.014981, state.Points(4))
+        ' The first bottom corner lies 0.1 square to the slope below the origin: (-0.005 / k, -0.1 / k).
+        AssertPoint(-0.0049938, -0.0998752, state.Points(5))
         AssertPoint(-0.304619, 0.015231, state.Points(9))
 
         ' The base flag alone slopes only the base bottom.

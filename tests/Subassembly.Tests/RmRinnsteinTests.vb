@@ -76,6 +76,10 @@ Public Class RmRinnsteinTests
         ' s = sqrt(1.0144): a rising slope shifts the bottom row 0.012 / s out, steps are 0.1 / s.
         AssertPoint(0.0992877, 0.0119145, state.Points(2))
         AssertPoint(0.1112022, -0.0873732, state.Points(3))
+        ' The first bottom corner lies 0.1 square to the slope below point 0: (0.012 / s, -0.1 / s),
+        ' on the bottom line; the bedding at x = 0 lies 0.2 below it.
+        AssertPoint(0.0119145, -0.0992877, state.Points(1))
+        AssertPoint(0, -0.2992877, state.Points(5))
         ' The bedding reaches the outer bottom corner (point 2n+1) for a rising slope.
         Assert.Equal(0.1112022, state.Points(6).Offset, 4)
         AssertPoint(0.1112022, 0.0133443, state.Points(7))

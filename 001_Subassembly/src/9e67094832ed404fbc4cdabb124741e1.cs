@@ -67,10 +67,9 @@ namespace Subassembly
 
         private static void ReportError()
         {
-            // The corridor state is looked up lazily on the first error and then reused for every
-            // later call.
-            if (_corridorState == null)
-                InitializeCorridorState();
+            // The corridor state is looked up lazily on every error, so errors go to the active
+            // document.
+            InitializeCorridorState();
 
             // Only NotFound and OutDated produce a message; any other status records nothing.
             if (_SACRuntimeFilesStatus == SACRuntimeFilesStatus.NotFound)
@@ -109,8 +108,8 @@ namespace Subassembly
             {
                 var civil3dAssembly = Assembly.LoadFrom(civil3dPath);
                 Type type = civil3dAssembly.GetType("Autodesk.Civil.ApplicationServices.CivilApplication");
-                // ActiveDocument is read once, so errors are always recorded against the document
-                // that was active at the first failure.
+                // ActiveDocument is read at each failure, so errors are recorded against the
+                // document that is active then.
                 var obj = type.InvokeMember("ActiveDocument", BindingFlags.DeclaredOnly | BindingFlags.Public | BindingFlags.Static | BindingFlags.GetProperty, null, null, null);
                 _corridorState = obj.GetType().InvokeMember("CorridorState", BindingFlags.DeclaredOnly | BindingFlags.Public | BindingFlags.Instance | BindingFlags.GetProperty, null, obj, null);
                 _recordErrorMethod = _corridorState.GetType().GetMethod("RecordError");

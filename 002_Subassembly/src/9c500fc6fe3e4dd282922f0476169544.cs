@@ -71,16 +71,13 @@ namespace Subassembly
         }
 
         /// <summary>
-        /// Resolves the host error sink lazily, on the first failed call, so a working setup never
+        /// Resolves the host error sink lazily, on each failed call, so a working setup never
         /// loads AeccDbMgd.dll through reflection. Reports only NotFound or OutDated; with
         /// Available it records nothing.
         /// </summary>
         static private void ReportError()
         {
-            if (_corridorState == null)
-            {
-                InitializeCorridorState();
-            }
+            InitializeCorridorState();
 
             if (_SACRuntimeFilesStatus == SACRuntimeFilesStatus.NotFound)
             {

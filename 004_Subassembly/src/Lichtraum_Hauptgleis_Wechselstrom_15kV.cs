@@ -39,9 +39,7 @@ namespace Subassembly {
                         needRecreateDLL = true;
                     }
                 } else {
-                    // A helper library that exists while the template is missing is left unloaded,
-                    // so every forwarding method runs with null MethodInfo fields.
-                    return;
+                    // A helper library that exists while the template is missing is loaded as it is.
                 }
             }
             if(needRecreateDLL) {
@@ -70,8 +68,7 @@ namespace Subassembly {
 
         private static void InitializeMethods(string dllFile) {
             try {
-                // Any failure here is swallowed, leaving some or all fields null; later calls then
-                // throw from Invoke instead of here.
+                // Any failure here is thrown on, so the type fails to initialise with its cause.
                 var asm = Assembly.LoadFrom(dllFile);
                 var subassemblyType = asm.GetType ("Autodesk.SubassemblyComposer.CivilRuntime.Lichtraum_Hauptgleis_Wechselstrom_15kV", true);
                 _DrawMethod = subassemblyType.GetMethod ("Draw");
@@ -80,6 +77,7 @@ namespace Subassembly {
                 _GetOutputParametersMethod = subassemblyType.GetMethod ("GetOutputParameters");
                 _subassemblyProxy = Activator.CreateInstance (subassemblyType);
             } catch(Exception) {
+                throw;
             }
         }
 
@@ -91,7 +89,7 @@ namespace Subassembly {
             using(Microsoft.CSharp.CSharpCodeProvider cscompiler = new Microsoft.CSharp.CSharpCodeProvider()) {
                 System.CodeDom.Compiler.CompilerResults compileResults = cscompiler.CompileAssemblyFromSource(param, sourceCodes);
                 if (compileResults.Errors.HasErrors)
-                    throw new ApplicationException("Failed to compile assembly from source!" + compileResults.Errors.ToString());
+                    throw new ApplicationException("Failed to compile assembly from source!" + string.Join(Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(compileResults.Errors)));
             }
         }
 

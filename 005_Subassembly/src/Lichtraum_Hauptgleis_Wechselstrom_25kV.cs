@@ -45,8 +45,7 @@ namespace Subassembly
 			}
 			else
 			{
-				//if it is an editor-less subassembly, or the tpl file is missing, do nothing
-				return;
+				//if it is an editor-less subassembly, or the tpl file is missing, load the existing dll
 			}
 
 			//create proxy dll
@@ -97,6 +96,7 @@ namespace Subassembly
 			}
 			catch(Exception)
 			{
+				throw;
 			}
 		}
         private static void CompileCodes(string sourceCodes, string[] assembliesReferenced, string outputDLLPath)
@@ -109,7 +109,7 @@ namespace Subassembly
 				System.CodeDom.Compiler.CompilerResults compilerResult = cp.CompileAssemblyFromSource(compilerParameters, sourceCodes);
 				if (compilerResult.Errors.HasErrors)
 				{
-					throw new System.ApplicationException("Failed to compile assembly from source!"+ compilerResult.Errors.ToString());
+					throw new System.ApplicationException("Failed to compile assembly from source!"+ string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(compilerResult.Errors)));
 				}
 			}
         }

@@ -65,13 +65,12 @@ namespace Subassembly {
     }
 
     /// <summary>
-    /// Corridor state is resolved lazily on the first failure, so the host assembly is only loaded
+    /// Corridor state is resolved lazily on each failure, so the host assembly is only loaded
     /// when an error actually needs reporting.
     /// </summary>
     private static void ReportError () {
       //Get the Corridor State used for error reporting
-      if (_corridorState == null)
-        InitializeCorridorState();
+      InitializeCorridorState();
       
       if (_SACRuntimeFilesStatus == SACRuntimeFilesStatus.NotFound) {
         //Report error if Subassembly.CivilRuntime.dll is not found

@@ -36,9 +36,7 @@ namespace Subassembly
 			}
 			else
 			{
-				// When a proxy exists but no template does, nothing is loaded and the method
-				// fields keep their null values.
-				return;
+				// When a proxy exists but no template does, the existing proxy is loaded as it is.
 			}
 			
 			if (shouldCompile)
@@ -70,8 +68,8 @@ namespace Subassembly
 			try
 			{
 				Assembly asm = Assembly.LoadFrom(dllFile);
-				// Passing true makes GetType throw when the type is absent, so the catch below
-				// handles that case too.
+				// Passing true makes GetType throw when the type is absent, so that case fails the
+				// type's initialisation too.
 				Type proxyType = asm.GetType("Autodesk.SubassemblyComposer.CivilRuntime.Lichtraum_Nebengleis_Gleichstrom_3kV", true);
 				 _DrawMethod = proxyType.GetMethod("Draw");
 				 _GetLogicalNamesMethod = proxyType.GetMethod("GetLogicalNames");
@@ -84,7 +82,7 @@ namespace Subassembly
 			}
 			catch(Exception)
 			{
-				return;
+				throw;
 			}
 		}	
 		
@@ -100,7 +98,7 @@ namespace Subassembly
 				CompilerResults compileResults = provider.CompileAssemblyFromSource(compileParameters, sourceCodes);
 				if(compileResults.Errors.HasErrors)
 				{
-					throw new ApplicationException("Failed to compile assembly from source!" + compileResults.Errors.ToString());
+					throw new ApplicationException("Failed to compile assembly from source!" + string.Join(Environment.NewLine, System.Linq.Enumerable.Cast<CompilerError>(compileResults.Errors)));
 				}
 			}
 		}

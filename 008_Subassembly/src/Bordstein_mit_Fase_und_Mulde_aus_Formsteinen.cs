@@ -72,10 +72,9 @@ namespace Subassembly
 
 		static void ReportError()
 		{
-			// The corridor state is fetched lazily and cached, so AeccDbMgd.dll is loaded only
-			// when there is an error to report.
-			if (corridorState == null)
-				InitializeCorridorState();
+			// The corridor state is fetched lazily on each error, so AeccDbMgd.dll is loaded only
+			// when there is an error to report, and the error goes to the active document.
+			InitializeCorridorState();
 
 			if (_SACRuntimeFilesStatus == SACRuntimeFilesStatus.NotFound)
 			{

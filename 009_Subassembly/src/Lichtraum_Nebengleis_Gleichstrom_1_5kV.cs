@@ -53,10 +53,7 @@ namespace Subassembly
                 }
                 else//If the Proxy DLL template file doesn't exist
                 {
-                    // With an existing proxy but no template, the method stops here and
-                    // InitializeMethods is never called, so all method fields stay null and every
-                    // instance call then throws NullReferenceException.
-                    return;
+                    // With an existing proxy but no template, the existing proxy is loaded as it is.
                 }
             }
 
@@ -92,15 +89,13 @@ namespace Subassembly
         /// \param[in] dllFile The fully expanded path of win32 DLL file of downloaded subassembly
         static private void InitializeMethods(string dllFile)
         {
-            // Any failure to load, find the type or create the instance is swallowed; fields set
-            // before the failing step keep their values and the rest stay null, so the error only
-            // appears later as a NullReferenceException in Draw or the other wrappers.
+            // Any failure to load, find the type or create the instance is thrown on, so the type
+            // fails to initialise with that cause.
             try
             {
                 Assembly proxy = Assembly.LoadFrom(dllFile);
                 // The type name must match the namespace and class produced by the template after
-                // the %SubassemblyClassName_Proxy% substitution, otherwise GetType throws and the
-                // catch below hides it.
+                // the %SubassemblyClassName_Proxy% substitution, otherwise GetType throws.
                 Type subassemblyType = proxy.GetType("Autodesk.SubassemblyComposer.CivilRuntime.Lichtraum_Nebengleis_Gleichstrom_1_5kV", true/*throwOnError*/);
                 _DrawMethod = subassemblyType.GetMethod("Draw");
                 _GetLogicalNamesMethod = subassemblyType.GetMethod("GetLogicalNames");
@@ -110,6 +105,7 @@ namespace Subassembly
             }
             catch (Exception)
             {
+                throw;
             }
         }
 
@@ -128,7 +124,7 @@ namespace Subassembly
                     // Thrown inside the static constructor, this surfaces to callers as
                     // TypeInitializationException and leaves the class unusable for the rest of
                     // the process.
-                    throw new ApplicationException("Failed to compile assembly from source!"+cr.Errors.ToString());
+                    throw new ApplicationException("Failed to compile assembly from source!"+string.Join(Environment.NewLine, System.Linq.Enumerable.Cast<CompilerError>(cr.Errors)));
                 }
             }
         }

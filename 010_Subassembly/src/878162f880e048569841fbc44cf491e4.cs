@@ -67,10 +67,8 @@ namespace Subassembly
 
         private static void ReportError()
         {
-            // The corridor state is looked up on the first error and then reused, so later errors
-            // stay with the document that was active at that moment.
-            if (_corridorState == null)
-                InitializeCorridorState();
+            // The corridor state is looked up on every error, so errors go to the active document.
+            InitializeCorridorState();
             // Available never reaches here, since callers report only when the extension is not
             // usable.
             if (_SACRuntimeFilesStatus == SACRuntimeFilesStatus.NotFound)

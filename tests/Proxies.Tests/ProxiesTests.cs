@@ -11,8 +11,9 @@ namespace Proxies.Tests
         static readonly string HostDir = AppDomain.CurrentDomain.BaseDirectory;
         static readonly string[] Calls = { "GetLogicalNames", "GetInputParameters", "GetOutputParameters", "Draw" };
 
-        // Runs the example host as a user does: mono SubassemblyHost.exe <part>.dll Subassembly.<part>
-        static string RunHost(string dir, string part)
+        // Runs the example host as a user does: mono SubassemblyHost.exe <part>.dll Subassembly.<part>;
+        // returns what it printed on both streams.
+        static string RunHost(string dir, string part, bool succeeds = true)
         {
             var info = new ProcessStartInfo("mono", "\"" + Path.Combine(dir, "SubassemblyHost.exe") + "\" " + part + ".dll Subassembly." + part)
             {
@@ -26,8 +27,8 @@ namespace Proxies.Tests
                 var error = process.StandardError.ReadToEndAsync();
                 string output = process.StandardOutput.ReadToEnd();
                 process.WaitForExit();
-                Assert.True(process.ExitCode == 0, output + error.Result);
-                return output;
+                Assert.True((process.ExitCode == 0) == succeeds, output + error.Result);
+                return output + error.Result;
             }
         }
 
@@ -60,6 +61,43 @@ namespace Proxies.Tests
             Assert.Equal(compiled, File.GetLastWriteTimeUtc(proxyDll));
         }
 
+        // A new folder holding copies of the given files of the host's folder.
+        static string NewHostFolder(params string[] files)
+        {
+            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            foreach (string file in files)
+                File.Copy(Path.Combine(HostDir, file), Path.Combine(dir, file));
+            return dir;
+        }
+
+        [Theory]
+        [InlineData("Lichtraum_Hauptgleis_Wechselstrom_15kV")]
+        [InlineData("Lichtraum_Hauptgleis_Wechselstrom_25kV")]
+        [InlineData("Lichtraum_Nebengleis_Gleichstrom_3kV")]
+        [InlineData("Lichtraum_Nebengleis_Gleichstrom_1_5kV")]
+        public void LoadsItsCompiledProxyWhenTheTemplateIsGoneAndFailsWithTheCauseWithoutTheRuntime(string part)
+        {
+            string dir = NewHostFolder("SubassemblyHost.exe", "AeccDbMgd.dll", "Subassembly.CivilRuntime.dll", "ProxyDllTemplate.tpl", part + ".dll");
+            string bare = NewHostFolder("SubassemblyHost.exe", "AeccDbMgd.dll", "ProxyDllTemplate.tpl", part + ".dll");
+            try
+            {
+                RunHost(dir, part);
+                File.Delete(Path.Combine(dir, "ProxyDllTemplate.tpl"));
+                Assert.Equal(Calls.Length, RunHost(dir, part).Split('\n').Count(l => l.StartsWith("SubassemblyProxy.")));
+
+                // The proxy can't reach the runtime: the part fails to initialise, naming why.
+                string output = RunHost(bare, part, false);
+                Assert.Contains("TypeInitializationException", output);
+                Assert.Contains("FileNotFoundException", output);
+            }
+            finally
+            {
+                Directory.Delete(dir, true);
+                Directory.Delete(bare, true);
+            }
+        }
+
         [Theory]
         [InlineData("GermanSA_Fahrbahn_innerorts")]
         [InlineData("Bordstein_mit_Fase_und_Betonmulde")]
@@ -68,13 +106,9 @@ namespace Proxies.Tests
         [InlineData("Bordstein_rechteckig_mit_Mulde_aus_Formsteinen")]
         public void RecordsASevereErrorPerCallWithoutTheRuntime(string part)
         {
-            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(dir);
+            string dir = NewHostFolder("SubassemblyHost.exe", "AeccDbMgd.dll", part + ".dll");
             try
             {
-                foreach (string file in new[] { "SubassemblyHost.exe", "AeccDbMgd.dll", part + ".dll" })
-                    File.Copy(Path.Combine(HostDir, file), Path.Combine(dir, file));
-
                 string output = RunHost(dir, part);
 
                 Assert.DoesNotContain("SubassemblyProxy.", output);

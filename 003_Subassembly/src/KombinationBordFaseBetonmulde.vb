@@ -535,7 +535,7 @@ Public Class KombinationBordFaseBetonmulde
         Case 1
           sCodes.Add("l" & (i + 1).ToString, "OK_Bordstein,Planung")
         Case 5
-          sCodes.Add("l" & (i + 1).ToString, "OK_Mulde,Planung")
+          sCodes.Add("l" & (i + 1).ToString, "OK_Fertigteilmulde,Planung")
         Case Else
           sCodes.Add("l" & (i + 1).ToString, "NONE")
       End Select
@@ -544,7 +544,7 @@ Public Class KombinationBordFaseBetonmulde
 
     sCodes.Add("s1", "Bordstein")
     sCodes.Add("s2", "Unterbeton")
-    sCodes.Add("s3", "Betonmulde")
+    sCodes.Add("s3", "Fertigteilmulde")
   End Sub
 
 End Class

@@ -255,7 +255,6 @@ Public Class KombinationBordFaseMuldeRechteckpflaster
         If anzahlPflastersteine < 2 Then anzahlPflastersteine = anzahlPflastersteineDefault
         If pflastersteinhoehe = 0.0 Then pflastersteinhoehe = pflastersteinhoeheDefault
         If pflastersteinhoehe < 0.0 Then pflastersteinhoehe = -pflastersteinhoehe
-        If muldentiefe = 0.0 Then muldentiefe = muldentiefeDefault
         If muldentiefe < 0.0 Then muldentiefe = -muldentiefe
         If pflastersteinbreite = 0.0 Then pflastersteinbreite = pflastersteinbreiteDefault
         If pflastersteinbreite < 0.0 Then pflastersteinbreite = -pflastersteinbreite

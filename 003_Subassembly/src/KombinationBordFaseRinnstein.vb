@@ -117,7 +117,7 @@ Public Class KombinationBordFaseRinnstein
         Try : anzahlRinnsteine = oParamsLong.Value("anzahlRinnsteine") : Catch : anzahlRinnsteine = anzahlRinnsteineDefault : End Try
         Try : rinnsteinhoehe = oParamsDouble.Value("rinnsteinHoehe") : Catch : rinnsteinhoehe = rinnsteinhoeheDefault : End Try
         Try : rinnsteinbreite = oParamsDouble.Value("rinnsteinBreite") : Catch : rinnsteinbreite = rinnsteinbreiteDefault : End Try
-        Try : querneigungRinnstein = oParamsDouble.Value("querneigungRinnstein") : Catch : querneigungRinnstein = 3 : End Try
+        Try : querneigungRinnstein = oParamsDouble.Value("querneigungRinnstein") : Catch : querneigungRinnstein = querneigungRinnsteinDefault : End Try
         Try : rsUeberhoehung = oParamsLong.Value("rsUeberhoehungsneigungVerwenden") : Catch : rsUeberhoehung = 0 : End Try
         ' All geometry below uses the slope returned here, not the entered value.
         querneigungRinnstein = Utilities.GetSlope(seite, CLng(rsUeberhoehung), corridorState, querneigungRinnstein)

@@ -470,7 +470,7 @@ Public Class KombinationBordRechteckigBetonmulde
             If Not i = 1 Then
                 Select Case i
                     Case 0 : paramc.Add("l" & (i + 1).ToString, "OK_Bordstein,Planung")
-                    Case 5 : paramc.Add("l" & (i + 1).ToString, "OK_Mulde,Planung")
+                    Case 5 : paramc.Add("l" & (i + 1).ToString, "OK_Fertigteilmulde,Planung")
                     Case Else : paramc.Add("l" & (i + 1).ToString, "NONE")
                 End Select
                 paramc.Add("p" & (i + 1).ToString, "NONE")
@@ -478,7 +478,7 @@ Public Class KombinationBordRechteckigBetonmulde
         Next
         paramc.Add("s1", "Bordstein")
         paramc.Add("s2", "Unterbeton")
-        paramc.Add("s3", "Betonmulde")
+        paramc.Add("s3", "Fertigteilmulde")
 
     End Sub
 

@@ -143,7 +143,7 @@ Public Class KombinationBordRechteckigRinnstein
         Try
             querneigungRinnstein = ParamsDouble.Value("querneigungRinnstein")
         Catch
-            querneigungRinnstein = 3
+            querneigungRinnstein = querneigungRinnsteinDefault
         End Try
         Dim rsUeberhoehungsneigungVerwenden
         Try

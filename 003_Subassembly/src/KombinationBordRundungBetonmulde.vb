@@ -552,7 +552,7 @@ Public Class KombinationBordRundungBetonmulde
                 Case 0
                     paramsString.Add("l" & (i + 1).ToString, "OK_Bordstein,Planung")
                 Case 4
-                    paramsString.Add("l" & (i + 1).ToString, "OK_Mulde,Planung")
+                    paramsString.Add("l" & (i + 1).ToString, "OK_Fertigteilmulde,Planung")
                 Case Else
                     paramsString.Add("l" & (i + 1).ToString, "NONE")
             End Select
@@ -563,7 +563,7 @@ Public Class KombinationBordRundungBetonmulde
         ' Shape codes.
         paramsString.Add("s1", "Bordstein")
         paramsString.Add("s2", "Unterbeton")
-        paramsString.Add("s3", "Betonmulde")
+        paramsString.Add("s3", "Fertigteilmulde")
     End Sub
 
 End Class

@@ -275,7 +275,6 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
             If pflastersteinhoehe = 0 Then pflastersteinhoehe = 0.1
             If pflastersteinhoehe < 0 Then pflastersteinhoehe = -pflastersteinhoehe
 
-            If muldentiefe = 0 Then muldentiefe = 0.03
             If muldentiefe < 0 Then muldentiefe = -muldentiefe
 
             If pflastersteinbreite = 0 Then pflastersteinbreite = 0.1

@@ -231,18 +231,20 @@ Public Class rmEntwaesserungsrinne
                 If hoeheAbdeckung < 0 Then hoeheAbdeckung = -hoeheAbdeckung
                 ' The limit reduces to rinnentiefe - rinnenbreiteInnen / 2 - 0.001, which is the
                 ' top of the semicircle minus 0.001. With defaults: 0.25 - 0.08 - 0.001 = 0.169,
-                ' so the cover height 0.05 stays.
-                If hoeheAbdeckung > rinnenhoehe - (rinnenhoehe - rinnentiefe) - rinnenbreiteInnen * 0.5 - 0.001 Then hoeheAbdeckung = rinnenhoehe - (rinnenhoehe - rinnentiefe) - rinnenbreiteInnen * 0.5 - 0.001
+                ' so the cover height 0.05 stays. Where that top is not 0.001 below the channel top,
+                ' the cover stays and the trough is lowered below.
+                If hoeheAbdeckung > rinnenhoehe - (rinnenhoehe - rinnentiefe) - rinnenbreiteInnen * 0.5 - 0.001 AndAlso rinnentiefe > rinnenbreiteInnen * 0.5 + 0.001 Then hoeheAbdeckung = rinnenhoehe - (rinnenhoehe - rinnentiefe) - rinnenbreiteInnen * 0.5 - 0.001
 
                 ' Keeps the trough bottom at -rinnentiefe at least 0.001 above the channel bottom
                 ' at -rinnenhoehe.
                 If rinnentiefe > rinnenhoehe - 0.001 Then rinnentiefe = rinnenhoehe - 0.001
                 ' If the arc top would reach the cover, the trough is lowered and the height
-                ' follows. Example: rinnenhoehe 0.12 sets rinnentiefe to 0.119. Then 0.119 - 0.081
-                ' = 0.038 < 0.05, so rinnentiefe becomes 0.131 and rinnenhoehe 0.132.
+                ' follows where the trough would reach the bottom. Example: rinnenhoehe 0.12 sets
+                ' rinnentiefe to 0.119. Then 0.119 - 0.081 = 0.038 < 0.05, so rinnentiefe becomes
+                ' 0.131 and rinnenhoehe 0.132.
                 If rinnentiefe - rinnenbreiteInnen * 0.5 - 0.001 < hoeheAbdeckung Then
                     rinnentiefe = hoeheAbdeckung + rinnenbreiteInnen * 0.5 + 0.001
-                    rinnenhoehe = rinnentiefe + 0.001
+                    rinnenhoehe = Math.Max(rinnenhoehe, rinnentiefe + 0.001)
                 End If
 
                 ' korrektur der Eingabeparameter

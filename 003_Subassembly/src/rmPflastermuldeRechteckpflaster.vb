@@ -203,15 +203,12 @@ Public Class rmPflastermuldeRechteckpflaster
                 anzahlPflastersteine = anzahlPflastersteineDefault
             End If
             ' For the lengths below, zero is replaced by the default and a negative value by its
-            ' absolute value.
+            ' absolute value; a zero muldentiefe stays and draws a flat gutter.
             If pflastersteinhoehe = 0 Then
                 pflastersteinhoehe = pflastersteinhoeheDefault
             End If
             If pflastersteinhoehe < 0 Then
                 pflastersteinhoehe = -pflastersteinhoehe
-            End If
-            If muldentiefe = 0 Then
-                muldentiefe = muldentiefeDefault
             End If
             If muldentiefe < 0 Then
                 muldentiefe = -muldentiefe

@@ -147,7 +147,7 @@ Public Class rmRinnstein
         Try
             querneigungRinnstein = pDbl.Value("querneigungRinnstein")
         Catch
-            querneigungRinnstein = 1
+            querneigungRinnstein = querneigungRinnsteinDefault
         End Try
         Dim rsUeberhoehungsneigungVerwenden As Object
         Try

@@ -71,11 +71,11 @@ Public Class KombinationBordFaseMuldeRechteckpflasterTests
         ' Fewer than two stones become the default five.
         Assert.Equal(27, Corridor.Draw(New KombinationBordFaseMuldeRechteckpflaster(), "anzahlPflastersteine=1").Points.Count)
 
-        ' -3 stones are three; depth 0 is the default 0.03, so the gutter stays curved; width 0
-        ' is 0.1 and a negative stone height is taken by its magnitude.
+        ' -3 stones are three; depth 0 lays them flat; width 0 is 0.1 and a negative stone height
+        ' is taken by its magnitude.
         Dim state = Corridor.Draw(New KombinationBordFaseMuldeRechteckpflaster(), "anzahlPflastersteine=-3", "muldentiefe=0", "pflastersteinbreite=0", "pflastersteinhoehe=-0.08", "hoeheDerFase=0.5")
         Assert.Equal(21, state.Points.Count)
-        Assert.True(state.Points(1).Elevation < -0.01)
+        AssertPoint(0.2, 0, state.Points(1))
         Assert.Equal(0.1, Distance(state.Points(0), state.Points(1)), 4)
         Assert.Equal(0.08, Distance(state.Points(0), state.Points(4)), 9)
         ' Chamfer height 0.001 below bordhoehe.

@@ -90,17 +90,17 @@ Public Class KombinationBordRechteckigMuldeRechteckpflasterTests
     End Sub
 
     <Fact>
-    Public Sub FallsBackOnCountAndDepth()
+    Public Sub FallsBackOnCountAndLaysDepthZeroFlat()
         ' Fewer than two stones fall back to five, a negative count counts by its size.
         Dim state = Corridor.Draw(New KombinationBordRechteckigMuldeRechteckpflaster(), "anzahlPflastersteine=1")
         Assert.Equal(26, state.Points.Count)
         state = Corridor.Draw(New KombinationBordRechteckigMuldeRechteckpflaster(), "anzahlPflastersteine=-2")
         Assert.Equal(17, state.Points.Count)
 
-        ' Depth 0 falls back to 0.03, so the gutter stays curved.
+        ' Depth 0 lays the five stones flat, 0.5 wide.
         state = Corridor.Draw(New KombinationBordRechteckigMuldeRechteckpflaster(), "muldentiefe=0")
-        Assert.Equal(0.5336959, Gesamtbreite(state).Value, 6)
-        Assert.InRange(state.Points(2).Elevation, -0.03, -0.02)
+        Assert.Equal(0.5, Gesamtbreite(state).Value, 6)
+        AssertPoint(0.3, 0, state.Points(2))
     End Sub
 
     <Fact>

@@ -72,12 +72,10 @@ Public Class KombinationBordRundungMuldeRechteckpflasterTests
         Assert.Equal(0.2, Distance(state.Points(0), state.Points(1)), 6)
         Assert.Equal(0, state.Points(9).Offset, 6)
 
-        ' One stone becomes five; depth 0 takes the default 0.03 (same arc as the defaults);
-        ' radius -0.2 -> 0.2 -> bordbreite - 0.001.
-        Dim defaults = Corridor.Draw(New KombinationBordRundungMuldeRechteckpflaster())
+        ' One stone becomes five; depth 0 lays them flat; radius -0.2 -> 0.2 -> bordbreite - 0.001.
         state = Corridor.Draw(New KombinationBordRundungMuldeRechteckpflaster(), "anzahlPflastersteine=1", "muldentiefe=0", "radius=-0.2")
         Assert.Equal(31, state.Points.Count)
-        AssertPoint(defaults.Points(2).Offset, defaults.Points(2).Elevation, state.Points(2))
+        AssertPoint(0.3, 0, state.Points(2))
         Dim face As Double = state.Points(6).Offset
         AssertPoint(face, 0.03 - 0.149, state.Points(16))
         AssertPoint(face + 0.149, 0.03, state.Points(21))

@@ -66,6 +66,19 @@ Public Class RmEntwaesserungsrinneTests
         AssertPoint(0.1, -0.131, state.Points(15))
         AssertPoint(-0.1, -0.132, state.Points(5))
 
+        ' The arc top limits the cover to 0.021; the height 0.23 stays.
+        state = Corridor.Draw(New rmEntwaesserungsrinne(), "rinnenhoehe=0.23", "rinnentiefe=0.102")
+        AssertPoint(0, -0.23, state.Points(1))
+        AssertPoint(0, -0.021, state.Points(10))
+        AssertPoint(0.1, -0.102, state.Points(15))
+
+        ' A trough 0.05 deep has its arc top above the channel top: the cover keeps 0.05 and the
+        ' trough sinks to 0.131 inside the height 0.5.
+        state = Corridor.Draw(New rmEntwaesserungsrinne(), "rinnenhoehe=0.5", "rinnentiefe=0.05")
+        AssertPoint(0, -0.5, state.Points(1))
+        AssertPoint(0, -0.05, state.Points(10))
+        AssertPoint(0.1, -0.131, state.Points(15))
+
         ' Inner width 0.5 shrinks to 0.198; the cover 0.5 to 0.25 - 0.099 - 0.001 = 0.15.
         state = Corridor.Draw(New rmEntwaesserungsrinne(), "rinnenbreiteInnen=0.5", "hoeheAbdeckung=0.5")
         AssertPoint(0.001, -0.15, state.Points(11))

@@ -75,12 +75,13 @@ Public Class RmPflastermuldeRechteckpflasterTests
         Dim state = Corridor.Draw(New rmPflastermuldeRechteckpflaster(), "anzahlPflastersteine=1")
         Assert.Equal(20, state.Points.Count)
 
-        ' Depth and width 0 take 0.03 and 0.1; height 0.12 and bed 0.3 from their negatives.
-        ' The last stone's corner now lies 0.12 * 0.03 / 0.1 inside.
+        ' Depth 0 lays the stones flat; width 0 takes 0.1; height 0.12 and bed 0.3 from their negatives.
         state = Corridor.Draw(New rmPflastermuldeRechteckpflaster(), "anzahlPflastersteine=2", "pflastersteinhoehe=-0.12", "muldentiefe=0", "pflastersteinbreite=0", "dickeUnterbeton=-0.3")
-        AssertPoint(HalfChord + 0.036, -0.03, state.Points(1))
-        AssertPoint(0, -1.2 * HalfChord, state.Points(6))
-        AssertPoint(0, -0.45, state.Points(8))
+        AssertPoint(0.1, 0, state.Points(1))
+        AssertPoint(0.2, -0.12, state.Points(3))
+        AssertPoint(0, -0.12, state.Points(6))
+        AssertPoint(0, -0.42, state.Points(8))
+        Assert.Equal(0.2, state.ParamsDouble.Value("gesamtbreite"), 6)
     End Sub
 
     <Fact>

@@ -16,12 +16,6 @@ namespace Subassembly {
         static MethodInfo _GetOutputParametersMethod = null;
 
         static Lichtraum_Hauptgleis_Wechselstrom_15kV() {
-            _subassemblyProxy = null;
-            _DrawMethod = null;
-            _GetLogicalNamesMethod = null;
-            _GetInputParametersMethod = null;
-            _GetOutputParametersMethod = null;
-
             string currentDir = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
             string proxyDLLFile = Path.Combine(currentDir, "e29a466cb84c4136ad10f2e742f7ef61_Proxy.dll");
             string solutionTemplatesDir = Path.GetDirectoryName(Application.ExecutablePath);
@@ -49,13 +43,10 @@ namespace Subassembly {
                 string sources = sourcesTemplate.Replace("%SubassemblyClassName_Proxy%", "Lichtraum_Hauptgleis_Wechselstrom_15kV");
                 sources = sources.Replace("%XamlFileName_Proxy%", "e29a466cb84c4136ad10f2e742f7ef61");
                 sources = sources.Replace("%Version_Proxy%", "10.0.1111.0");
-                var windowsAssemblyLocation = "System.Windows.Forms.dll";
-                var csharpAssemblyLocation = "Microsoft.CSharp.dll";
-                var systemAssemblyLocation = "System.dll";
                 string[] assemblies = new string[] {
-                    windowsAssemblyLocation,
-                    csharpAssemblyLocation,
-                    systemAssemblyLocation
+                    "System.Windows.Forms.dll",
+                    "Microsoft.CSharp.dll",
+                    "System.dll"
                 };
                 // The old library is removed before compiling; if compilation then fails, the
                 // exception escapes the static constructor and the type cannot be used for the
@@ -67,18 +58,14 @@ namespace Subassembly {
         }
 
         private static void InitializeMethods(string dllFile) {
-            try {
-                // Any failure here is thrown on, so the type fails to initialise with its cause.
-                var asm = Assembly.LoadFrom(dllFile);
-                var subassemblyType = asm.GetType ("Autodesk.SubassemblyComposer.CivilRuntime.Lichtraum_Hauptgleis_Wechselstrom_15kV", true);
-                _DrawMethod = subassemblyType.GetMethod ("Draw");
-                _GetLogicalNamesMethod = subassemblyType.GetMethod ("GetLogicalNames");
-                _GetInputParametersMethod = subassemblyType.GetMethod ("GetInputParameters");
-                _GetOutputParametersMethod = subassemblyType.GetMethod ("GetOutputParameters");
-                _subassemblyProxy = Activator.CreateInstance (subassemblyType);
-            } catch(Exception) {
-                throw;
-            }
+            // Any failure here is thrown on, so the type fails to initialise with its cause.
+            var asm = Assembly.LoadFrom(dllFile);
+            var subassemblyType = asm.GetType ("Autodesk.SubassemblyComposer.CivilRuntime.Lichtraum_Hauptgleis_Wechselstrom_15kV", true);
+            _DrawMethod = subassemblyType.GetMethod ("Draw");
+            _GetLogicalNamesMethod = subassemblyType.GetMethod ("GetLogicalNames");
+            _GetInputParametersMethod = subassemblyType.GetMethod ("GetInputParameters");
+            _GetOutputParametersMethod = subassemblyType.GetMethod ("GetOutputParameters");
+            _subassemblyProxy = Activator.CreateInstance (subassemblyType);
         }
 
         private static void CompileCodes(string sourceCodes, string[] assembliesReferenced, string outputDLLPath) {

@@ -23,7 +23,7 @@ namespace Subassembly
 		static Lichtraum_Hauptgleis_Wechselstrom_25kV()
 		{
 			string executeDirPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
-			string dllFileName = Path.Combine(executeDirPath, "3f3417c33ae4410388eb93f501b0733c" + "_Proxy.dll");
+			string dllFileName = Path.Combine(executeDirPath, "3f3417c33ae4410388eb93f501b0733c_Proxy.dll");
 			string ACDExeFilePath = Path.GetDirectoryName(Application.ExecutablePath);
 			string proxyDllTplFile = Path.Combine(ACDExeFilePath, "ProxyDllTemplate.tpl");
 
@@ -60,10 +60,7 @@ namespace Subassembly
 				sourceCodes = sourceCodes.Replace("%Version_Proxy%", "10.0.1111.0");
 
 				//Compile Code
-				string assembly1 = "System.Windows.Forms.dll";
-				string assembly2 = "Microsoft.CSharp.dll";
-				string assembly3 = "System.dll";
-				string[] assembliesReferenced = new string[] { assembly1, assembly2, assembly3};
+				string[] assembliesReferenced = new string[] { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 
 				// Delete first so a failed compile cannot leave the previous library in place;
 				// CompileCodes throws on errors, which ends this static constructor and surfaces
@@ -79,25 +76,17 @@ namespace Subassembly
 
 		private static void InitializeMethods(string dllFile)
 		{
-			try
-			{
-				Assembly dll = Assembly.LoadFrom(dllFile);
-				// throwOnError is true, so a missing type raises inside the try instead of
-				// returning null.
-				Type subassemblyProxyType = dll.GetType("Autodesk.SubassemblyComposer.CivilRuntime." + "Lichtraum_Hauptgleis_Wechselstrom_25kV", true);
-				_DrawMethod = subassemblyProxyType.GetMethod("Draw");
-				_GetLogicalNamesMethod = subassemblyProxyType.GetMethod("GetLogicalNames");
-				_GetInputParametersMethod = subassemblyProxyType.GetMethod("GetInputParameters");
-				_GetOutputParametersMethod = subassemblyProxyType.GetMethod("GetOutputParameters");
+			Assembly dll = Assembly.LoadFrom(dllFile);
+			// throwOnError is true, so a missing type throws instead of returning null.
+			Type subassemblyProxyType = dll.GetType("Autodesk.SubassemblyComposer.CivilRuntime.Lichtraum_Hauptgleis_Wechselstrom_25kV", true);
+			_DrawMethod = subassemblyProxyType.GetMethod("Draw");
+			_GetLogicalNamesMethod = subassemblyProxyType.GetMethod("GetLogicalNames");
+			_GetInputParametersMethod = subassemblyProxyType.GetMethod("GetInputParameters");
+			_GetOutputParametersMethod = subassemblyProxyType.GetMethod("GetOutputParameters");
 
-				// Created last, so the instance is set only after all four method lookups have
-				// run.
-				_subassemblyProxy = Activator.CreateInstance(subassemblyProxyType);
-			}
-			catch(Exception)
-			{
-				throw;
-			}
+			// Created last, so the instance is set only after all four method lookups have
+			// run.
+			_subassemblyProxy = Activator.CreateInstance(subassemblyProxyType);
 		}
         private static void CompileCodes(string sourceCodes, string[] assembliesReferenced, string outputDLLPath)
         {

@@ -47,10 +47,7 @@ namespace Subassembly
 				proxyCompileCodes = proxyCompileCodes.Replace("%XamlFileName_Proxy%", "ed8cd409b70b4e95a374e05761223d1c");
 				proxyCompileCodes = proxyCompileCodes.Replace("%Version_Proxy%", "10.0.1111.0");
 
-				string systemWindowsForms_dll = "System.Windows.Forms.dll";
-				string microsoftCSharp_dll = "Microsoft.CSharp.dll";
-				string system_dll = "System.dll";
-				string[] referenceAssemblies = new string[] { systemWindowsForms_dll, microsoftCSharp_dll, system_dll };
+				string[] referenceAssemblies = new string[] { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 				
 				// The old proxy is removed first, so only the fresh compile output is left at this
 				// path.
@@ -65,25 +62,18 @@ namespace Subassembly
 
 		private static void InitializeMethods(string dllFile)
 		{
-			try
-			{
-				Assembly asm = Assembly.LoadFrom(dllFile);
-				// Passing true makes GetType throw when the type is absent, so that case fails the
-				// type's initialisation too.
-				Type proxyType = asm.GetType("Autodesk.SubassemblyComposer.CivilRuntime.Lichtraum_Nebengleis_Gleichstrom_3kV", true);
-				 _DrawMethod = proxyType.GetMethod("Draw");
-				 _GetLogicalNamesMethod = proxyType.GetMethod("GetLogicalNames");
-				 _GetInputParametersMethod = proxyType.GetMethod("GetInputParameters");
-				 _GetOutputParametersMethod = proxyType.GetMethod("GetOutputParameters");
-				
-				// One proxy instance is shared by every instance of this class, because all the
-				// fields are static.
-				_subassemblyProxy = Activator.CreateInstance(proxyType);
-			}
-			catch(Exception)
-			{
-				throw;
-			}
+			Assembly asm = Assembly.LoadFrom(dllFile);
+			// Passing true makes GetType throw when the type is absent, so that case fails the
+			// type's initialisation too.
+			Type proxyType = asm.GetType("Autodesk.SubassemblyComposer.CivilRuntime.Lichtraum_Nebengleis_Gleichstrom_3kV", true);
+			_DrawMethod = proxyType.GetMethod("Draw");
+			_GetLogicalNamesMethod = proxyType.GetMethod("GetLogicalNames");
+			_GetInputParametersMethod = proxyType.GetMethod("GetInputParameters");
+			_GetOutputParametersMethod = proxyType.GetMethod("GetOutputParameters");
+			
+			// One proxy instance is shared by every instance of this class, because all the
+			// fields are static.
+			_subassemblyProxy = Activator.CreateInstance(proxyType);
 		}	
 		
 		private static void CompileCodes(string sourceCodes, string[] assembliesReferenced, string outputDLLPath)

@@ -14,14 +14,6 @@ namespace Subassembly
     {
         static Lichtraum_Nebengleis_Gleichstrom_1_5kV()
         {
-            // These fields already default to null; the explicit reset documents that a failed
-            // setup leaves them null.
-            _subassemblyProxy = null;
-            _DrawMethod = null;
-            _GetLogicalNamesMethod = null;
-            _GetInputParametersMethod = null;
-            _GetOutputParametersMethod = null;
-
             //Get the working folder, where the original subassembly files and "ProxyDllTemplate.tpl" locates
             string currentDir = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
 
@@ -64,20 +56,17 @@ namespace Subassembly
                 string codeTemplate = File.ReadAllText(templateFileName);
                 // The placeholder strings must match the template text exactly; an unmatched one
                 // is left in the source and the compile is likely to fail.
-                string soureCodes = codeTemplate.Replace("%SubassemblyClassName_Proxy%", "Lichtraum_Nebengleis_Gleichstrom_1_5kV");
-                soureCodes = soureCodes.Replace("%XamlFileName_Proxy%", "1f5eae19292a478c9008b4a69a9d3003");
-                soureCodes = soureCodes.Replace("%Version_Proxy%", "10.0.1111.0");
-                string DllNameReferenced_forms = "System.Windows.Forms.dll";
-                string DllNameReferenced_csharp = "Microsoft.CSharp.dll";
-                string DllNameReferenced_sys = "System.dll";
-                string[] assembliesReferenced = { DllNameReferenced_forms, DllNameReferenced_csharp, DllNameReferenced_sys};
+                string sourceCodes = codeTemplate.Replace("%SubassemblyClassName_Proxy%", "Lichtraum_Nebengleis_Gleichstrom_1_5kV");
+                sourceCodes = sourceCodes.Replace("%XamlFileName_Proxy%", "1f5eae19292a478c9008b4a69a9d3003");
+                sourceCodes = sourceCodes.Replace("%Version_Proxy%", "10.0.1111.0");
+                string[] assembliesReferenced = { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 
                 //If the Proxy DLL subassembly file already exists, remove it first
                 if (File.Exists(dllPath))
                     File.Delete(dllPath);
 
                 //Compile source codes to Proxy DLL
-                CompileCodes(soureCodes, assembliesReferenced, dllPath);
+                CompileCodes(sourceCodes, assembliesReferenced, dllPath);
             }
 
             //Initialize all needed methods of Proxy DLL downloadable subassembly
@@ -91,22 +80,15 @@ namespace Subassembly
         {
             // Any failure to load, find the type or create the instance is thrown on, so the type
             // fails to initialise with that cause.
-            try
-            {
-                Assembly proxy = Assembly.LoadFrom(dllFile);
-                // The type name must match the namespace and class produced by the template after
-                // the %SubassemblyClassName_Proxy% substitution, otherwise GetType throws.
-                Type subassemblyType = proxy.GetType("Autodesk.SubassemblyComposer.CivilRuntime.Lichtraum_Nebengleis_Gleichstrom_1_5kV", true/*throwOnError*/);
-                _DrawMethod = subassemblyType.GetMethod("Draw");
-                _GetLogicalNamesMethod = subassemblyType.GetMethod("GetLogicalNames");
-                _GetInputParametersMethod = subassemblyType.GetMethod("GetInputParameters");
-                _GetOutputParametersMethod = subassemblyType.GetMethod("GetOutputParameters");
-                _subassemblyProxy = Activator.CreateInstance(subassemblyType);
-            }
-            catch (Exception)
-            {
-                throw;
-            }
+            Assembly proxy = Assembly.LoadFrom(dllFile);
+            // The type name must match the namespace and class produced by the template after
+            // the %SubassemblyClassName_Proxy% substitution, otherwise GetType throws.
+            Type subassemblyType = proxy.GetType("Autodesk.SubassemblyComposer.CivilRuntime.Lichtraum_Nebengleis_Gleichstrom_1_5kV", true/*throwOnError*/);
+            _DrawMethod = subassemblyType.GetMethod("Draw");
+            _GetLogicalNamesMethod = subassemblyType.GetMethod("GetLogicalNames");
+            _GetInputParametersMethod = subassemblyType.GetMethod("GetInputParameters");
+            _GetOutputParametersMethod = subassemblyType.GetMethod("GetOutputParameters");
+            _subassemblyProxy = Activator.CreateInstance(subassemblyType);
         }
 
         static private void CompileCodes(string sourceCodes, string[] assembliesReferenced, string outputDLLPath)

@@ -9,14 +9,7 @@ namespace Subassembly
     {
         static GermanSA_Fahrbahn_innerorts()
         {
-            _subassemblyProxy = null;
-            _DrawMethod = null;
-            _GetLogicalNamesMethod = null;
-            _GetInputParametersMethod = null;
-            _GetOutputParametersMethod = null;
             _SACRuntimeFilesStatus = SACRuntimeFilesStatus.NotFound;
-            _corridorState = null;
-            _recordErrorMethod = null;
 
             // Resolved against the host executable's folder, not this assembly's folder, so the
             // runtime must sit beside the host program.
@@ -107,22 +100,22 @@ namespace Subassembly
             if (File.Exists(civil3dPath))
             {
                 var civil3dAssembly = Assembly.LoadFrom(civil3dPath);
-                Type type = civil3dAssembly.GetType("Autodesk.Civil.ApplicationServices.CivilApplication");
+                Type civilApplicationType = civil3dAssembly.GetType("Autodesk.Civil.ApplicationServices.CivilApplication");
                 // ActiveDocument is read at each failure, so errors are recorded against the
                 // document that is active then.
-                var obj = type.InvokeMember("ActiveDocument", BindingFlags.DeclaredOnly | BindingFlags.Public | BindingFlags.Static | BindingFlags.GetProperty, null, null, null);
-                _corridorState = obj.GetType().InvokeMember("CorridorState", BindingFlags.DeclaredOnly | BindingFlags.Public | BindingFlags.Instance | BindingFlags.GetProperty, null, obj, null);
+                var activeDocument = civilApplicationType.InvokeMember("ActiveDocument", BindingFlags.DeclaredOnly | BindingFlags.Public | BindingFlags.Static | BindingFlags.GetProperty, null, null, null);
+                _corridorState = activeDocument.GetType().InvokeMember("CorridorState", BindingFlags.DeclaredOnly | BindingFlags.Public | BindingFlags.Instance | BindingFlags.GetProperty, null, activeDocument, null);
                 _recordErrorMethod = _corridorState.GetType().GetMethod("RecordError");
 
-                var type2 = civil3dAssembly.GetType("Autodesk.Civil.Runtime.CorridorError");
-                var fieldInfo = type2.GetField("None");
+                var corridorErrorType = civil3dAssembly.GetType("Autodesk.Civil.Runtime.CorridorError");
+                var fieldInfo = corridorErrorType.GetField("None");
                 // Enum values are read by reflection and stored as int, so RecordError receives
                 // the host's numeric values without a compile-time reference to that assembly.
-                _corridorError_None = (int)fieldInfo.GetValue(type2);
+                _corridorError_None = (int)fieldInfo.GetValue(corridorErrorType);
 
-                var type3 = civil3dAssembly.GetType("Autodesk.Civil.Runtime.CorridorErrorLevel");
-                fieldInfo = type3.GetField("Severe");
-                _corridorErrorLevel_Severe = (int)fieldInfo.GetValue(type3);
+                var corridorErrorLevelType = civil3dAssembly.GetType("Autodesk.Civil.Runtime.CorridorErrorLevel");
+                fieldInfo = corridorErrorLevelType.GetField("Severe");
+                _corridorErrorLevel_Severe = (int)fieldInfo.GetValue(corridorErrorLevelType);
 
             }
             else

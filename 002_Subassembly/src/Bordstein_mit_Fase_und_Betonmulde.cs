@@ -30,7 +30,6 @@ namespace Subassembly
             // The runtime is looked up beside the host executable, not beside this assembly; the
             // XAML file in GetXamlFile is looked up beside this assembly instead.
             string subassemblyRuntimeDll = Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "Subassembly.CivilRuntime.dll");
-            _subassemblyProxy = null;
             if (File.Exists(subassemblyRuntimeDll))
             {
                 Assembly subassemblyRuntimeAssembly = Assembly.LoadFrom(subassemblyRuntimeDll);

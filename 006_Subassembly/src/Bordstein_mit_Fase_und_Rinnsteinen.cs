@@ -14,16 +14,8 @@ namespace Subassembly {
   /// </summary>
   public class Bordstein_mit_Fase_und_Rinnsteinen {
     static Bordstein_mit_Fase_und_Rinnsteinen () {
-      _subassemblyProxy = null;
-      _DrawMethod = null;
-      _GetLogicalNamesMethod = null;
-      _GetInputParametersMethod = null;
-      _GetOutputParametersMethod = null;
       // NotFound is the default, so any early exit leaves the public methods on the error path.
       _SACRuntimeFilesStatus = SACRuntimeFilesStatus.NotFound;
-      
-      _corridorState = null;
-      _recordErrorMethod = null;
       
       // Set the location of the assemblies under this same folder.
       string executionFolder = Path.GetDirectoryName (Application.ExecutablePath);
@@ -101,12 +93,12 @@ namespace Subassembly {
     /// </summary>
     private static void InitializeCorridorState () {
       string executionFolder = Path.GetDirectoryName (Application.ExecutablePath);
-      string strFile = Path.Combine (executionFolder, "AeccDbMgd.dll");
+      string aeccDbMgdFile = Path.Combine (executionFolder, "AeccDbMgd.dll");
       
-      if (File.Exists (strFile)) {
-        Assembly assembly = Assembly.LoadFrom (strFile);
-        Type activeDocumentType = assembly.GetType ("Autodesk.Civil.ApplicationServices.CivilApplication");
-        object doc = activeDocumentType.InvokeMember ("ActiveDocument",
+      if (File.Exists (aeccDbMgdFile)) {
+        Assembly assembly = Assembly.LoadFrom (aeccDbMgdFile);
+        Type civilApplicationType = assembly.GetType ("Autodesk.Civil.ApplicationServices.CivilApplication");
+        object doc = civilApplicationType.InvokeMember ("ActiveDocument",
                        BindingFlags.DeclaredOnly | BindingFlags.Public | BindingFlags.Static | BindingFlags.GetProperty, 
                        null, null,  null);
         _corridorState = doc.GetType().InvokeMember ("CorridorState", 

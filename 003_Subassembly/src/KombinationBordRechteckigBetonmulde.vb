@@ -45,7 +45,7 @@ Public Class KombinationBordRechteckigBetonmulde
         Dim params As Autodesk.Civil.Runtime.ParamLongCollection = corridorState.ParamsLong
         Dim paramd As Autodesk.Civil.Runtime.ParamDoubleCollection = corridorState.ParamsDouble
 
-        params.Add("Side", 0)
+        params.Add("Side", seiteDefault)
         paramd.Add("bordhoehe", bordhoeheDefault)
         paramd.Add("auftrittshoehe", auftrittshoeheDefault)
         paramd.Add("bordbreite", bordbreiteDefault)
@@ -58,7 +58,7 @@ Public Class KombinationBordRechteckigBetonmulde
         paramd.Add("versatzRueckenstuetze", versatzRueckenstuetzeDefault)
         paramd.Add("abtreppungRueckenstuetze", abtreppungRueckenstuetzeDefault)
         paramd.Add("vorgabequerneigung", vorgabequerneigungDefault)
-        params.Add("ueberhoehungsneigungVerwenden", 0)
+        params.Add("ueberhoehungsneigungVerwenden", ueberhoehungsneigungVerwendenDefault)
 
         Dim paramc As Autodesk.Civil.Runtime.ParamStringCollection = corridorState.ParamsString
         ' Index 1 is skipped, so there is no l2 or p2; nothing in DrawImplement reads lc(1) or
@@ -94,7 +94,7 @@ Public Class KombinationBordRechteckigBetonmulde
         ' Side 1 mirrors every offset; any other value draws with S = 1.
         If Es = 1 Then S = -1
 
-        Dim Hb0, Bmh, Ka, Hm, T, WmH, WmS, Du As Double
+        Dim Hb0, Bmh, Ka, Du, T, WmH, WmS, Hm As Double
         Dim Br, Va, At, Vq As Double
         ' Each value falls back to its constant when it cannot be read; zero and negative
         ' values are handled in the checks further down.
@@ -117,9 +117,9 @@ Public Class KombinationBordRechteckigBetonmulde
         End Try
 
         Try
-            Du = paramd.Value("muldenhoehe")
+            Hm = paramd.Value("muldenhoehe")
         Catch
-            Du = muldenhoeheDefault
+            Hm = muldenhoeheDefault
         End Try
 
         Try
@@ -141,9 +141,9 @@ Public Class KombinationBordRechteckigBetonmulde
         End Try
 
         Try
-            Hm = paramd.Value("dickeUnterbeton")
+            Du = paramd.Value("dickeUnterbeton")
         Catch
-            Hm = dickeUnterbetonDefault
+            Du = dickeUnterbetonDefault
         End Try
 
         Try
@@ -212,22 +212,22 @@ Public Class KombinationBordRechteckigBetonmulde
         If Bmh >= Hb0 Then Bmh = Hb0 - 0.001
         If Ka = 0 Then Ka = bordbreiteDefault
         If Ka < 0 Then Ka = -Ka
-        If Hm = 0 Then Hm = dickeUnterbetonDefault
-        If Hm < 0 Then Hm = -Hm
-        If Du = 0 Then Du = muldenhoeheDefault
+        If Du = 0 Then Du = dickeUnterbetonDefault
         If Du < 0 Then Du = -Du
-        ' Keeps the gutter underside -Du above the base bottom at Bmh - Hb0 - Hm. With the
+        If Hm = 0 Then Hm = muldenhoeheDefault
+        If Hm < 0 Then Hm = -Hm
+        ' Keeps the gutter underside -Hm above the base bottom at Bmh - Hb0 - Du. With the
         ' defaults the limit is 0.3 + 0.2 - 0.12 = 0.38.
-        If Du >= Hb0 + Hm - Bmh Then Du = Hb0 + Hm - Bmh - 0.001
-        ' Zero is allowed here and selects the flat bottom. T stays below Du so the gutter
+        If Hm >= Hb0 + Du - Bmh Then Hm = Hb0 + Du - Bmh - 0.001
+        ' Zero is allowed here and selects the flat bottom. T stays below Hm so the gutter
         ' keeps material under its lowest point.
         If T < 0 Then T = -T
-        If T >= Du Then T = Du - 0.001
+        If T >= Hm Then T = Hm - 0.001
 
         If WmH = 0 Then WmH = muldenbreiteDefault
         If WmH < 0 Then WmH = -WmH
         ' The gutter is never narrower than it is high.
-        If WmH < Du Then WmH = Du
+        If WmH < Hm Then WmH = Hm
         If WmS = 0 Then WmS = seitenbreiteDefault
         If WmS < 0 Then WmS = -WmS
         ' Keeps the bottom width WmH - 2 * WmS at zero or more; exactly half selects the
@@ -252,8 +252,6 @@ Public Class KombinationBordRechteckigBetonmulde
 
         'Punkte
         Dim L, Hx As Double
-        L = 0.0#
-        Hx = 0.0#
         ' Twenty points at fixed indices. The codes, links and shapes below address them by
         ' index, so every branch must fill all of cp(0) to cp(7).
         Dim cp(19) As Point
@@ -310,7 +308,7 @@ Public Class KombinationBordRechteckigBetonmulde
         cp(7) = corridorPoints.Add(L, Hx, "")
         L = 0.0#
         cp(8) = corridorPoints.Add(L, Hx, "")
-        Hx = -Du
+        Hx = -Hm
         cp(9) = corridorPoints.Add(L, Hx, "")
 
         L = S * WmH
@@ -338,7 +336,7 @@ Public Class KombinationBordRechteckigBetonmulde
         Next
 
         L = 0.0#
-        Hx = Hx - Hm
+        Hx = Hx - Du
         cp(16) = corridorPoints.Add(L, Hx, "")
         L = S * (WmH + Ka + Br)
         ' The base bottom starts at offset 0 and falls by Vq per unit width out to the back
@@ -449,7 +447,7 @@ Public Class KombinationBordRechteckigBetonmulde
         corridorShapes.Add(Pa, paramc.Value("s2"))
 
         'Parameterdefinitionen neu laden
-        params.Add("Side", 0)
+        params.Add("Side", seiteDefault)
 
         paramd.Add("bordhoehe", bordhoeheDefault)
         paramd.Add("auftrittshoehe", auftrittshoeheDefault)
@@ -463,7 +461,7 @@ Public Class KombinationBordRechteckigBetonmulde
         paramd.Add("versatzRueckenstuetze", versatzRueckenstuetzeDefault)
         paramd.Add("abtreppungRueckenstuetze", abtreppungRueckenstuetzeDefault)
         paramd.Add("vorgabequerneigung", vorgabequerneigungDefault)
-        params.Add("ueberhoehungsneigungVerwenden", 0)
+        params.Add("ueberhoehungsneigungVerwenden", ueberhoehungsneigungVerwendenDefault)
 
         paramc = corridorState.ParamsString
         For i As Byte = 0 To 12

@@ -180,22 +180,22 @@ Public Class KombinationBordRechteckigMuldeFormsteine
         ' base.
         vorgabequerneigung = Utilities.GetSlope(Side, ueberhoehungsneigungVerwenden, corridorState, vorgabequerneigung)
 
-        Dim sLayerNames(12) As String
+        Dim sLinkCodes(12) As String
         Dim sPointCodes(12) As String
         Dim i As Byte
         For i = 0 To 12
             ' Slot 1 of both arrays is never filled and never read.
             If i <> 1 Then
                 Try
-                    sLayerNames(i) = pS.Value("l" & (i + 1).ToString)
+                    sLinkCodes(i) = pS.Value("l" & (i + 1).ToString)
                 Catch
                     Select Case i
                         Case 0
-                            sLayerNames(i) = "OK_Bordstein,Planung"
+                            sLinkCodes(i) = "OK_Bordstein,Planung"
                         Case 5
-                            sLayerNames(i) = "OK_Pflastermulde,Planung"
+                            sLinkCodes(i) = "OK_Pflastermulde,Planung"
                         Case Else
-                            sLayerNames(i) = "NONE"
+                            sLinkCodes(i) = "NONE"
                     End Select
                 End Try
                 Try
@@ -207,39 +207,39 @@ Public Class KombinationBordRechteckigMuldeFormsteine
         Next
         ' A zero value falls back to its default and a negative value is mirrored, so the lengths
         ' below are used as magnitudes.
-        If bordhoehe = 0.0 Then bordhoehe = Subassembly.KombinationBordRechteckigMuldeFormsteine.bordhoeheDefault
+        If bordhoehe = 0.0 Then bordhoehe = bordhoeheDefault
         If bordhoehe < 0.0 Then bordhoehe = -bordhoehe
-        If auftrittshoehe = 0.0 Then auftrittshoehe = Subassembly.KombinationBordRechteckigMuldeFormsteine.auftrittshoeheDefault
+        If auftrittshoehe = 0.0 Then auftrittshoehe = auftrittshoeheDefault
         If auftrittshoehe < 0.0 Then auftrittshoehe = -auftrittshoehe
         ' Keeps the kerb bottom, at auftrittshoehe - bordhoehe, below the gutter's top level of 0.
         If auftrittshoehe >= bordhoehe Then auftrittshoehe = bordhoehe - 0.001
-        If bordbreite = 0.0 Then bordbreite = Subassembly.KombinationBordRechteckigMuldeFormsteine.bordbreiteDefault
+        If bordbreite = 0.0 Then bordbreite = bordbreiteDefault
         If bordbreite < 0.0 Then bordbreite = -bordbreite
         If anzahlPflastersteine < 0 Then anzahlPflastersteine = -anzahlPflastersteine
         ' At least three stones keep at least one inner stone with the lowered top. With a single
         ' stone the gutter end index 2n would equal 2 and overwrite that point.
         If anzahlPflastersteine < 3 Then anzahlPflastersteine = 3
-        If steinhoeheMittig = 0.0 Then steinhoeheMittig = Subassembly.KombinationBordRechteckigMuldeFormsteine.steinhoeheMittigDefault
+        If steinhoeheMittig = 0.0 Then steinhoeheMittig = steinhoeheMittigDefault
         If steinhoeheMittig < 0.0 Then steinhoeheMittig = -steinhoeheMittig
-        If steinhoeheAussen = 0.0 Then steinhoeheAussen = Subassembly.KombinationBordRechteckigMuldeFormsteine.steinhoeheAussenDefault
+        If steinhoeheAussen = 0.0 Then steinhoeheAussen = steinhoeheAussenDefault
         If steinhoeheAussen < 0.0 Then steinhoeheAussen = -steinhoeheAussen
         ' The inner stones' top lies at steinhoeheMittig - steinhoeheAussen, so this keeps it at
         ' or below the gutter's outer edges and never above them.
         If steinhoeheAussen < steinhoeheMittig Then steinhoeheAussen = steinhoeheMittig
-        If steinbreiteAussen = 0.0 Then steinbreiteAussen = Subassembly.KombinationBordRechteckigMuldeFormsteine.steinbreiteAussenDefault
+        If steinbreiteAussen = 0.0 Then steinbreiteAussen = steinbreiteAussenDefault
         If steinbreiteAussen < 0.0 Then steinbreiteAussen = -steinbreiteAussen
-        If steinbreiteInnen = 0.0 Then steinbreiteInnen = Subassembly.KombinationBordRechteckigMuldeFormsteine.steinbreiteInnenDefault
+        If steinbreiteInnen = 0.0 Then steinbreiteInnen = steinbreiteInnenDefault
         If steinbreiteInnen < 0.0 Then steinbreiteInnen = -steinbreiteInnen
-        If dickeUnterbeton = 0.0 Then dickeUnterbeton = Subassembly.KombinationBordRechteckigMuldeFormsteine.dickeUnterbetonDefault
+        If dickeUnterbeton = 0.0 Then dickeUnterbeton = dickeUnterbetonDefault
         If dickeUnterbeton < 0.0 Then dickeUnterbeton = -dickeUnterbeton
-        If breiteRueckenstuetze = 0.0 Then breiteRueckenstuetze = Subassembly.KombinationBordRechteckigMuldeFormsteine.breiteRueckenstuetzeDefault
+        If breiteRueckenstuetze = 0.0 Then breiteRueckenstuetze = breiteRueckenstuetzeDefault
         If breiteRueckenstuetze < 0.0 Then breiteRueckenstuetze = -breiteRueckenstuetze
-        If versatzRueckenstuetze = 0.0 Then versatzRueckenstuetze = Subassembly.KombinationBordRechteckigMuldeFormsteine.versatzRueckenstuetzeDefault
+        If versatzRueckenstuetze = 0.0 Then versatzRueckenstuetze = versatzRueckenstuetzeDefault
         If versatzRueckenstuetze < 0.0 Then versatzRueckenstuetze = -versatzRueckenstuetze
         ' Keeps the top of the rear support, at auftrittshoehe - versatzRueckenstuetze, above the
         ' kerb bottom.
         If versatzRueckenstuetze >= bordhoehe Then versatzRueckenstuetze = bordhoehe - 0.001
-        If abtreppungRueckenstuetze = 0.0 Then abtreppungRueckenstuetze = Subassembly.KombinationBordRechteckigMuldeFormsteine.abtreppungRueckenstuetzeDefault
+        If abtreppungRueckenstuetze = 0.0 Then abtreppungRueckenstuetze = abtreppungRueckenstuetzeDefault
         If abtreppungRueckenstuetze < 0.0 Then abtreppungRueckenstuetze = -abtreppungRueckenstuetze
         ' Keeps the rear support's step point, at auftrittshoehe - versatzRueckenstuetze -
         ' abtreppungRueckenstuetze, above the kerb bottom at auftrittshoehe - bordhoehe. It relies
@@ -325,18 +325,18 @@ Public Class KombinationBordRechteckigMuldeFormsteine
             oLinkPoints(0) = oPoint(2 * k)
             oLinkPoints(1) = oPoint(2 * k - 2)
             oLink(k - 1) = oLinks.Add(oLinkPoints, "")
-            Utilities.AddCodeToLink(oLinks, oLink(k - 1).Index, sLayerNames(5))
+            Utilities.AddCodeToLink(oLinks, oLink(k - 1).Index, sLinkCodes(5))
         Next
         For k = 1 To anzahlPflastersteine
             oLinkPoints(0) = oPoint(2 * k - 1)
             oLinkPoints(1) = oPoint(2 * k + 1)
             oLink(k + anzahlPflastersteine - 1) = oLinks.Add(oLinkPoints, "")
-            Utilities.AddCodeToLink(oLinks, oLink(k + anzahlPflastersteine - 1).Index, sLayerNames(7))
+            Utilities.AddCodeToLink(oLinks, oLink(k + anzahlPflastersteine - 1).Index, sLinkCodes(7))
         Next
         oLinkPoints(0) = oPoint(0)
         oLinkPoints(1) = oPoint(1)
         oLink(2 * anzahlPflastersteine) = oLinks.Add(oLinkPoints, "")
-        Utilities.AddCodeToLink(oLinks, oLink(2 * anzahlPflastersteine).Index, sLayerNames(6))
+        Utilities.AddCodeToLink(oLinks, oLink(2 * anzahlPflastersteine).Index, sLinkCodes(6))
         ' Interior joints between stones carry no code.
         For k = 1 To anzahlPflastersteine - 1
             oLinkPoints(0) = oPoint(2 * k)
@@ -346,15 +346,15 @@ Public Class KombinationBordRechteckigMuldeFormsteine
         oLinkPoints(0) = oPoint(2 * anzahlPflastersteine)
         oLinkPoints(1) = oPoint(2 * anzahlPflastersteine + 1)
         oLink(3 * anzahlPflastersteine) = oLinks.Add(oLinkPoints, "")
-        Utilities.AddCodeToLink(oLinks, oLink(3 * anzahlPflastersteine).Index, sLayerNames(8))
+        Utilities.AddCodeToLink(oLinks, oLink(3 * anzahlPflastersteine).Index, sLinkCodes(8))
         oLinkPoints(0) = oPoint(2 * anzahlPflastersteine + 5)
         oLinkPoints(1) = oPoint(2 * anzahlPflastersteine + 2)
         oLink(3 * anzahlPflastersteine + 1) = oLinks.Add(oLinkPoints, "")
-        Utilities.AddCodeToLink(oLinks, oLink(3 * anzahlPflastersteine + 1).Index, sLayerNames(2))
+        Utilities.AddCodeToLink(oLinks, oLink(3 * anzahlPflastersteine + 1).Index, sLinkCodes(2))
         oLinkPoints(0) = oPoint(2 * anzahlPflastersteine + 2)
         oLinkPoints(1) = oPoint(2 * anzahlPflastersteine + 3)
         oLink(3 * anzahlPflastersteine + 2) = oLinks.Add(oLinkPoints, "")
-        Utilities.AddCodeToLink(oLinks, oLink(3 * anzahlPflastersteine + 2).Index, sLayerNames(0))
+        Utilities.AddCodeToLink(oLinks, oLink(3 * anzahlPflastersteine + 2).Index, sLinkCodes(0))
         oLinkPoints(0) = oPoint(2 * anzahlPflastersteine + 3)
         oLinkPoints(1) = oPoint(2 * anzahlPflastersteine + 4)
         oLink(3 * anzahlPflastersteine + 3) = oLinks.Add(oLinkPoints, "")
@@ -362,7 +362,7 @@ Public Class KombinationBordRechteckigMuldeFormsteine
         oLinkPoints(1) = oPoint(2 * anzahlPflastersteine + 5)
         oLink(3 * anzahlPflastersteine + 4) = oLinks.Add(oLinkPoints, "")
         For i = 0 To 1
-            Utilities.AddCodeToLink(oLinks, oLink(3 * anzahlPflastersteine + 3 + i).Index, sLayerNames(4 - i))
+            Utilities.AddCodeToLink(oLinks, oLink(3 * anzahlPflastersteine + 3 + i).Index, sLinkCodes(4 - i))
         Next
         ' Link 3n+6 spans the whole gutter bottom as one edge of the base, separate from the
         ' per-stone bottom links.
@@ -381,7 +381,7 @@ Public Class KombinationBordRechteckigMuldeFormsteine
             oLink(i + 3 * anzahlPflastersteine + 7) = oLinks.Add(oLinkPoints, "")
         Next
         For i = 0 To 3
-            Utilities.AddCodeToLink(oLinks, oLink(3 * anzahlPflastersteine + 7 + i).Index, sLayerNames(9 + i))
+            Utilities.AddCodeToLink(oLinks, oLink(3 * anzahlPflastersteine + 7 + i).Index, sLinkCodes(9 + i))
         Next
         oLinkPoints(0) = oPoint(2 * anzahlPflastersteine + 9)
         oLinkPoints(1) = oPoint(2 * anzahlPflastersteine + 4)

@@ -196,11 +196,11 @@ Public Class KombinationBordRechteckigMuldeRechteckpflaster
             pflastersteinbreite = pflastersteinbreiteDefault
         End Try
 
-        Dim dickeUntebeton As Double
+        Dim dickeUnterbeton As Double
         Try
-            dickeUntebeton = paramsDouble.Value("dickeUnterbeton")
+            dickeUnterbeton = paramsDouble.Value("dickeUnterbeton")
         Catch
-            dickeUntebeton = dickeUnterbetonDefault
+            dickeUnterbeton = dickeUnterbetonDefault
         End Try
 
         Dim breiteRueckenstuetze As Double
@@ -290,10 +290,8 @@ Public Class KombinationBordRechteckigMuldeRechteckpflaster
         If (pflastersteinbreite = 0.0) Then pflastersteinbreite = pflastersteinbreiteDefault
         If (pflastersteinbreite < 0) Then pflastersteinbreite = -pflastersteinbreite
 
-        If (dickeUntebeton = 0.0) Then dickeUntebeton = dickeUnterbetonDefault
-        If (dickeUntebeton < 0) Then dickeUntebeton = -dickeUntebeton
-        If (dickeUntebeton = 0.0) Then dickeUntebeton = dickeUnterbetonDefault
-        If (dickeUntebeton < 0) Then dickeUntebeton = -dickeUntebeton
+        If (dickeUnterbeton = 0.0) Then dickeUnterbeton = dickeUnterbetonDefault
+        If (dickeUnterbeton < 0) Then dickeUnterbeton = -dickeUnterbeton
 
         If (breiteRueckenstuetze = 0.0) Then breiteRueckenstuetze = breiteRueckenstuetzeDefault
         If (breiteRueckenstuetze < 0) Then breiteRueckenstuetze = -breiteRueckenstuetze
@@ -321,16 +319,15 @@ Public Class KombinationBordRechteckigMuldeRechteckpflaster
         Dim erste_Richtung As Double = anzahlPflastersteine * pflastersteinbreite / 2 ' Stelle an der der erste im Grund befindliche Pflasterstein seine Querneigung ändert
 
         If muldentiefe = 0.0 Then 'Unkurvierte Mulde
-            Dim querneigung_pflastersteine As Double = pflastersteinbreite
             For i As Long = 0 To anzahlPflastersteine
                 p(i) = points.Add(offset, elevation, "")
-                offset -= side * querneigung_pflastersteine
+                offset -= side * pflastersteinbreite
             Next
         Else 'Kurvierte Mulde: Pflasterbreite Editiert ggf und erste Richtung auch editiert
             ' Upper bound of the search. n chords of length b cannot span more than n·b, so the
             ' interval is [0, n·b] and the start value n·b/2 is its midpoint.
-            Dim faktor_delta_k As Double = anzahlPflastersteine * pflastersteinbreite
-            Dim delta_k_alt As Double = 0.0
+            Dim obergrenze As Double = anzahlPflastersteine * pflastersteinbreite
+            Dim untergrenze As Double = 0.0
             ' Twenty halvings narrow the interval to n·b/2^20. With the defaults (n = 5, b = 0.1)
             ' that is 0.5/1048576 ≈ 4.8e-7 m, and x comes out at about 0.495 m.
             For ii As Byte = 1 To 20
@@ -341,11 +338,11 @@ Public Class KombinationBordRechteckigMuldeRechteckpflaster
                 ' exactly when each of the n chords is shorter than pflastersteinbreite b, and
                 ' then x must grow.
                 If ((-(erste_Richtung ^ 2) / (4 * muldentiefe)) - muldentiefe + (pflastersteinbreite / Math.Sin(2 / anzahlPflastersteine * Math.Atan(2 * muldentiefe / erste_Richtung))) > 0.0) Then
-                    delta_k_alt = erste_Richtung
-                    erste_Richtung = (faktor_delta_k + erste_Richtung) / 2
+                    untergrenze = erste_Richtung
+                    erste_Richtung = (obergrenze + erste_Richtung) / 2
                 Else
-                    faktor_delta_k = erste_Richtung
-                    erste_Richtung = (delta_k_alt + erste_Richtung) / 2
+                    obergrenze = erste_Richtung
+                    erste_Richtung = (untergrenze + erste_Richtung) / 2
                 End If
             Next
             ' Height of the circle centre above the chord, h = x²/(8t) − t/2. R = h + t is the
@@ -373,10 +370,9 @@ Public Class KombinationBordRechteckigMuldeRechteckpflaster
                 ' Here the stones are spaced b horizontally, not along the curve. Each elevation
                 ' is computed after offset has moved on, so it belongs to the next point; p(0)
                 ' keeps elevation 0 from above.
-                Dim querneigung_pflastersteine As Double = pflastersteinbreite
                 For i As Long = 0 To anzahlPflastersteine
                     p(i) = points.Add(offset, elevation, "")
-                    offset -= side * querneigung_pflastersteine
+                    offset -= side * pflastersteinbreite
                     elevation = (4 * muldentiefe / (anzahlPflastersteine * pflastersteinbreite) ^ 2 * (offset - side * (anzahlPflastersteine * pflastersteinbreite) / 2) ^ 2 - muldentiefe)
                 Next
             End If
@@ -425,7 +421,7 @@ Public Class KombinationBordRechteckigMuldeRechteckpflaster
         p(3 * anzahlPflastersteine + 5) = points.Add(offset, elevation, "")
         offset = 0.0
         p(3 * anzahlPflastersteine + 6) = points.Add(offset, elevation, "")
-        elevation = auftrittshoehe - bordhoehe - dickeUntebeton
+        elevation = auftrittshoehe - bordhoehe - dickeUnterbeton
         p(3 * anzahlPflastersteine + 7) = points.Add(offset, elevation, "")
         ' Cross slope applies only to the bedding underside, measured from offset 0. An offset of
         ' 0.8 m at −0.025 lowers this point by 0.02 m; the gutter and curb stay unsloped.
@@ -520,42 +516,42 @@ Public Class KombinationBordRechteckigMuldeRechteckpflaster
 
         'Shapes
         Dim shapes As ShapeCollection = corridorState.Shapes
-        Dim linksOfTwo(3) As Link
+        Dim shapeLinks(3) As Link
         'A - Die Mulde (m)
         For i As Long = 1 To anzahlPflastersteine
-            linksOfTwo(0) = k(i - 1)
-            linksOfTwo(1) = k(2 * i + 2 * anzahlPflastersteine - 1)
-            linksOfTwo(2) = k(i - 1 + anzahlPflastersteine)
-            linksOfTwo(3) = k(2 * i + 2 * anzahlPflastersteine - 2)
-            shapes.Add(linksOfTwo, paramsString.Value("s3"))
+            shapeLinks(0) = k(i - 1)
+            shapeLinks(1) = k(2 * i + 2 * anzahlPflastersteine - 1)
+            shapeLinks(2) = k(i - 1 + anzahlPflastersteine)
+            shapeLinks(3) = k(2 * i + 2 * anzahlPflastersteine - 2)
+            shapes.Add(shapeLinks, paramsString.Value("s3"))
         Next
         'Der Beton
-        ReDim linksOfTwo(3)
-        linksOfTwo(0) = k(4 * anzahlPflastersteine)
-        linksOfTwo(1) = k(4 * anzahlPflastersteine + 1)
-        linksOfTwo(2) = k(4 * anzahlPflastersteine + 2)
-        linksOfTwo(3) = k(4 * anzahlPflastersteine + 3)
-        shapes.Add(linksOfTwo, paramsString.Value("s1"))
+        ReDim shapeLinks(3)
+        shapeLinks(0) = k(4 * anzahlPflastersteine)
+        shapeLinks(1) = k(4 * anzahlPflastersteine + 1)
+        shapeLinks(2) = k(4 * anzahlPflastersteine + 2)
+        shapeLinks(3) = k(4 * anzahlPflastersteine + 3)
+        shapes.Add(shapeLinks, paramsString.Value("s1"))
         'C-Steine
-        Dim linksOfThree((3 * anzahlPflastersteine) + 8) As Link
+        Dim unterbetonLinks((3 * anzahlPflastersteine) + 8) As Link
         'B -Der Unterbeton (Erster und Letzter der Links müssen einzeln behandelt werden!)
-        linksOfThree(0) = k(4 * anzahlPflastersteine + 3)
-        linksOfThree(1) = k(4 * anzahlPflastersteine + 4)
-        linksOfThree(2) = k(4 * anzahlPflastersteine + 5)
+        unterbetonLinks(0) = k(4 * anzahlPflastersteine + 3)
+        unterbetonLinks(1) = k(4 * anzahlPflastersteine + 4)
+        unterbetonLinks(2) = k(4 * anzahlPflastersteine + 5)
         For i As Long = 1 To anzahlPflastersteine
             ' Each stone adds its side at p(i−1), its bottom and its side at p(i). The boundary
             ' thus dips under every stone and continues from p(0) to p(n), and the wedges between
             ' tilted stones fall inside the bedding.
-            linksOfThree(3 * i) = k(2 * i + 2 * (anzahlPflastersteine - 1))
-            linksOfThree(3 * i + 1) = k(i + anzahlPflastersteine - 1)
-            linksOfThree(3 * i + 2) = k(2 * i + 2 * anzahlPflastersteine - 1)
+            unterbetonLinks(3 * i) = k(2 * i + 2 * (anzahlPflastersteine - 1))
+            unterbetonLinks(3 * i + 1) = k(i + anzahlPflastersteine - 1)
+            unterbetonLinks(3 * i + 2) = k(2 * i + 2 * anzahlPflastersteine - 1)
         Next
         ' Closes the loop with k(4n+6)..k(4n+11): from p(n) to the origin, down to the bedding
         ' bottom, out, up the step and back to the curb's outer bottom corner.
         For i As Long = 1 To 6
-            linksOfThree(3 * anzahlPflastersteine + i + 2) = k(4 * anzahlPflastersteine + i + 5)
+            unterbetonLinks(3 * anzahlPflastersteine + i + 2) = k(4 * anzahlPflastersteine + i + 5)
         Next
-        shapes.Add(linksOfThree, paramsString.Value("s2"))
+        shapes.Add(unterbetonLinks, paramsString.Value("s2"))
 
         ' Same names and defaults as GetInputParametersImplement; keep both lists in step.
         params.Add("Side", seiteDefault)

@@ -97,10 +97,10 @@ Public Class KombinationBordRechteckigRinnstein
         Catch
             Side = seiteDefault
         End Try
-        Dim i As Integer = 1
+        Dim iSide As Integer = 1
         ' Side = 1 mirrors every offset to the negative side; any other value draws to the
         ' positive side.
-        If Side = 1 Then i = -1 Else i = 1
+        If Side = 1 Then iSide = -1 Else iSide = 1
 
         Dim bordhoehe As Double
         Try
@@ -166,7 +166,7 @@ Public Class KombinationBordRechteckigRinnstein
         Try
             breiteRueckenstuetze = ParamsDouble.Value("breiteRueckenstuetze")
         Catch
-            breiteRueckenstuetze = rinnsteinbreiteDefault
+            breiteRueckenstuetze = breiteRueckenstuetzeDefault
         End Try
         Dim versatzRueckenstuetze As Double
         Try
@@ -196,27 +196,26 @@ Public Class KombinationBordRechteckigRinnstein
         vorgabequerneigung = Utilities.GetSlope(Side, ueberhoehungsneigungVerwenden, corridorState, vorgabequerneigung)
 
         ' Thirteen slots (0..12), one per code suffix 1..13.
-        Dim n As Integer = 12
-        Dim instanceName(n) As String
-        Dim pointLinksDefaultName(n) As String
+        Dim linkCodes(12) As String
+        Dim pointCodes(12) As String
         For nr As Byte = 0 To 12
             If nr <> 1 Then
                 Try
-                    instanceName(nr) = ParamsString.Value("l" & (nr + 1).ToString())
+                    linkCodes(nr) = ParamsString.Value("l" & (nr + 1).ToString())
                 Catch
                     Select Case nr
                         Case 0
-                            instanceName(nr) = "OK_Bordstein,Planung"
+                            linkCodes(nr) = "OK_Bordstein,Planung"
                         Case 5
-                            instanceName(nr) = "OK_Rinnstein,Planung"
+                            linkCodes(nr) = "OK_Rinnstein,Planung"
                         Case Else
-                            instanceName(nr) = "NONE"
+                            linkCodes(nr) = "NONE"
                     End Select
                 End Try
                 Try
-                    pointLinksDefaultName(nr) = ParamsString.Value("p" & (nr + 1).ToString())
+                    pointCodes(nr) = ParamsString.Value("p" & (nr + 1).ToString())
                 Catch
-                    pointLinksDefaultName(nr) = "NONE"
+                    pointCodes(nr) = "NONE"
                 End Try
                 
             End If
@@ -246,7 +245,7 @@ Public Class KombinationBordRechteckigRinnstein
         If rinnsteinbreite = 0 Then rinnsteinbreite = rinnsteinbreiteDefault
         If rinnsteinbreite < 0 Then rinnsteinbreite = -rinnsteinbreite
 
-        If breiteRueckenstuetze = 0 Then breiteRueckenstuetze = rinnsteinbreiteDefault
+        If breiteRueckenstuetze = 0 Then breiteRueckenstuetze = breiteRueckenstuetzeDefault
         If breiteRueckenstuetze < 0 Then breiteRueckenstuetze = -breiteRueckenstuetze
         If versatzRueckenstuetze = 0 Then versatzRueckenstuetze = versatzRueckenstuetzeDefault
         If versatzRueckenstuetze < 0 Then versatzRueckenstuetze = -versatzRueckenstuetze
@@ -272,44 +271,44 @@ Public Class KombinationBordRechteckigRinnstein
             ' Shifts the top row by the horizontal part of the stone thickness, so the stone sides
             ' stand square to the slope. Example: h 0.1, slope -0.025 gives 0.025 * 0.1 / 1.0003 ≈
             ' 0.0025.
-            lastOffset = i * Math.Abs(querneigungRinnstein) * rinnsteinhoehe / Math.Sqrt(1 + querneigungRinnstein ^ 2)
-            lastElevation = querneigungRinnstein * i * lastOffset
+            lastOffset = iSide * Math.Abs(querneigungRinnstein) * rinnsteinhoehe / Math.Sqrt(1 + querneigungRinnstein ^ 2)
+            lastElevation = querneigungRinnstein * iSide * lastOffset
         End If
         points(0) = pointCollection.Add(lastOffset, lastElevation, "")
-        Utilities.AddCodeToPoint(pointCollection, points(0).Index, pointLinksDefaultName(6))
+        Utilities.AddCodeToPoint(pointCollection, points(0).Index, pointCodes(6))
 
         ' Turns the stone width measured along the slope into a horizontal step. Example: 0.1 /
         ' sqrt(1.000625) ≈ 0.09997.
         rinnsteinbreite = rinnsteinbreite / (Math.Sqrt(1 + querneigungRinnstein ^ 2))
         For j As Long = 1 To anzahlRinnsteine
-            lastOffset = lastOffset + i * rinnsteinbreite
-            lastElevation = querneigungRinnstein * i * lastOffset
+            lastOffset = lastOffset + iSide * rinnsteinbreite
+            lastElevation = querneigungRinnstein * iSide * lastOffset
             points(2 * j) = pointCollection.Add(lastOffset, lastElevation, "")
         Next
-        Utilities.AddCodeToPoint(pointCollection, points(2 * anzahlRinnsteine).Index, pointLinksDefaultName(5))
+        Utilities.AddCodeToPoint(pointCollection, points(2 * anzahlRinnsteine).Index, pointCodes(5))
 
         ' For a rising slope the bottom row takes the shift instead of the top row.
         If querneigungRinnstein > 0 Then
-            lastOffset = i * Math.Abs(querneigungRinnstein) * rinnsteinhoehe / Math.Sqrt(1 + querneigungRinnstein ^ 2)
-            lastElevation = querneigungRinnstein * i * lastOffset
+            lastOffset = iSide * Math.Abs(querneigungRinnstein) * rinnsteinhoehe / Math.Sqrt(1 + querneigungRinnstein ^ 2)
+            lastElevation = querneigungRinnstein * iSide * lastOffset
         Else
             lastOffset = 0
         End If
 
         ' Vertical gap between two parallel lines of slope s that lie h apart: h * sqrt(1 + s²).
         ' Example: 0.1 gives ≈ 0.10003.
-        Dim horizontalDistanceBetweenRinnstein As Double = -rinnsteinhoehe * Math.Sqrt(1 + querneigungRinnstein ^ 2)
+        Dim verticalDistanceBetweenRinnstein As Double = -rinnsteinhoehe * Math.Sqrt(1 + querneigungRinnstein ^ 2)
 
-        lastElevation = querneigungRinnstein * i * lastOffset + horizontalDistanceBetweenRinnstein
+        lastElevation = querneigungRinnstein * iSide * lastOffset + verticalDistanceBetweenRinnstein
         points(1) = pointCollection.Add(lastOffset, lastElevation, "")
-        Utilities.AddCodeToPoint(pointCollection, points(1).Index, pointLinksDefaultName(7))
+        Utilities.AddCodeToPoint(pointCollection, points(1).Index, pointCodes(7))
 
         For j As Long = 1 To anzahlRinnsteine
-            lastOffset = lastOffset + i * rinnsteinbreite
-            lastElevation = querneigungRinnstein * i * lastOffset + horizontalDistanceBetweenRinnstein
+            lastOffset = lastOffset + iSide * rinnsteinbreite
+            lastElevation = querneigungRinnstein * iSide * lastOffset + verticalDistanceBetweenRinnstein
             points(2 * j + 1) = pointCollection.Add(lastOffset, lastElevation, "")
         Next
-        Utilities.AddCodeToPoint(pointCollection, points(2 * anzahlRinnsteine + 1).Index, pointLinksDefaultName(8))
+        Utilities.AddCodeToPoint(pointCollection, points(2 * anzahlRinnsteine + 1).Index, pointCodes(8))
 
         ' The kerb face starts at the outer stone corner lying farthest out: the bottom corner
         ' when the slope rises, the top corner otherwise.
@@ -323,10 +322,10 @@ Public Class KombinationBordRechteckigRinnstein
         points(2 * anzahlRinnsteine + 3) = pointCollection.Add(lastOffset, lastElevation, "")
         lastElevation = points(2 * anzahlRinnsteine + 3).Elevation + auftrittshoehe
         points(2 * anzahlRinnsteine + 4) = pointCollection.Add(lastOffset, lastElevation, "")
-        Utilities.AddCodeToPoint(pointCollection, points(2 * anzahlRinnsteine + 4).Index, pointLinksDefaultName(0))
+        Utilities.AddCodeToPoint(pointCollection, points(2 * anzahlRinnsteine + 4).Index, pointCodes(0))
 
         'Punkt Bord oben-außen
-        lastOffset = points(2 * anzahlRinnsteine + 3).Offset + i * bordbreite
+        lastOffset = points(2 * anzahlRinnsteine + 3).Offset + iSide * bordbreite
         points(2 * anzahlRinnsteine + 5) = pointCollection.Add(lastOffset, lastElevation, "")
         lastElevation = lastElevation - bordhoehe
         points(2 * anzahlRinnsteine + 6) = pointCollection.Add(lastOffset, lastElevation, "")
@@ -335,7 +334,7 @@ Public Class KombinationBordRechteckigRinnstein
         points(2 * anzahlRinnsteine + 7) = pointCollection.Add(lastOffset, lastElevation, "")
         For j As Byte = 0 To 2
             ' Codes p5, p4 and p3 in that order.
-            Utilities.AddCodeToPoint(pointCollection, points(2 * anzahlRinnsteine + 5 + j).Index, pointLinksDefaultName(4 - j))
+            Utilities.AddCodeToPoint(pointCollection, points(2 * anzahlRinnsteine + 5 + j).Index, pointCodes(4 - j))
         Next
 
         'Punkt Rinnstein unten außen
@@ -344,7 +343,7 @@ Public Class KombinationBordRechteckigRinnstein
         lastElevation = lastElevation - dickeUnterbeton
         points(2 * anzahlRinnsteine + 8) = pointCollection.Add(lastOffset, lastElevation, "")
         'Punkt Rückenstütze unten außen
-        lastOffset = points(2 * anzahlRinnsteine + 5).Offset + i * breiteRueckenstuetze
+        lastOffset = points(2 * anzahlRinnsteine + 5).Offset + iSide * breiteRueckenstuetze
         ' The bedding underside falls with the cross slope over the full offset from the origin.
         ' Example: offset 0.55, slope -0.025 gives -0.01375.
         lastElevation = lastElevation + vorgabequerneigung * Math.Abs(lastOffset)
@@ -360,7 +359,7 @@ Public Class KombinationBordRechteckigRinnstein
         points(2 * anzahlRinnsteine + 11) = pointCollection.Add(lastOffset, lastElevation, "")
 
         For j As Byte = 0 To 3
-            Utilities.AddCodeToPoint(pointCollection, points(2 * anzahlRinnsteine + 8 + j).Index, pointLinksDefaultName(9 + j))
+            Utilities.AddCodeToPoint(pointCollection, points(2 * anzahlRinnsteine + 8 + j).Index, pointCodes(9 + j))
         Next
 
         Dim LinkCollection As Autodesk.Civil.DatabaseServices.LinkCollection = corridorState.Links
@@ -376,20 +375,20 @@ Public Class KombinationBordRechteckigRinnstein
             harr(0) = points(2 * j)
             harr(1) = points(2 * j - 2)
             links(j - 1) = LinkCollection.Add(harr, "")
-            Utilities.AddCodeToLink(LinkCollection, links(j - 1).Index, instanceName(5))
+            Utilities.AddCodeToLink(LinkCollection, links(j - 1).Index, linkCodes(5))
         Next
         For j As Long = 1 To anzahlRinnsteine
             harr(0) = points(2 * j - 1)
             harr(1) = points(2 * j + 1)
             links(j + anzahlRinnsteine - 1) = LinkCollection.Add(harr, "")
-            Utilities.AddCodeToLink(LinkCollection, links(j + anzahlRinnsteine - 1).Index, instanceName(7))
+            Utilities.AddCodeToLink(LinkCollection, links(j + anzahlRinnsteine - 1).Index, linkCodes(7))
         Next
 
         'draw link rinnstein boden
         harr(0) = points(0)
         harr(1) = points(1)
         links(2 * anzahlRinnsteine) = LinkCollection.Add(harr, "")
-        Utilities.AddCodeToLink(LinkCollection, links(2 * anzahlRinnsteine).Index, instanceName(6))
+        Utilities.AddCodeToLink(LinkCollection, links(2 * anzahlRinnsteine).Index, linkCodes(6))
 
         For j As Long = 1 To anzahlRinnsteine - 1
             harr(0) = points(2 * j)
@@ -399,17 +398,17 @@ Public Class KombinationBordRechteckigRinnstein
         harr(0) = points(2 * anzahlRinnsteine)
         harr(1) = points(2 * anzahlRinnsteine + 1)
         links(3 * anzahlRinnsteine) = LinkCollection.Add(harr, "")
-        Utilities.AddCodeToLink(LinkCollection, links(3 * anzahlRinnsteine).Index, instanceName(8))
+        Utilities.AddCodeToLink(LinkCollection, links(3 * anzahlRinnsteine).Index, linkCodes(8))
         ' The kerb outline runs 3n+1..3n+4. Link 3n+4 is also the first link of the bedding
         ' outline.
         harr(0) = points(2 * anzahlRinnsteine + 7)
         harr(1) = points(2 * anzahlRinnsteine + 4)
         links(3 * anzahlRinnsteine + 1) = LinkCollection.Add(harr, "")
-        Utilities.AddCodeToLink(LinkCollection, links(3 * anzahlRinnsteine + 1).Index, instanceName(2))
+        Utilities.AddCodeToLink(LinkCollection, links(3 * anzahlRinnsteine + 1).Index, linkCodes(2))
         harr(0) = points(2 * anzahlRinnsteine + 4)
         harr(1) = points(2 * anzahlRinnsteine + 5)
         links(3 * anzahlRinnsteine + 2) = LinkCollection.Add(harr, "")
-        Utilities.AddCodeToLink(LinkCollection, links(3 * anzahlRinnsteine + 2).Index, instanceName(0))
+        Utilities.AddCodeToLink(LinkCollection, links(3 * anzahlRinnsteine + 2).Index, linkCodes(0))
         harr(0) = points(2 * anzahlRinnsteine + 5)
         harr(1) = points(2 * anzahlRinnsteine + 6)
         links(3 * anzahlRinnsteine + 3) = LinkCollection.Add(harr, "")
@@ -417,7 +416,7 @@ Public Class KombinationBordRechteckigRinnstein
         harr(1) = points(2 * anzahlRinnsteine + 7)
         links(3 * anzahlRinnsteine + 4) = LinkCollection.Add(harr, "")
         For j As Byte = 0 To 1
-            Utilities.AddCodeToLink(LinkCollection, links(3 * anzahlRinnsteine + 3 + j).Index, instanceName(4 - j))
+            Utilities.AddCodeToLink(LinkCollection, links(3 * anzahlRinnsteine + 3 + j).Index, linkCodes(4 - j))
         Next
         ' Links 3n+5..3n+10 retrace the kerb foot, the last stone side, the stone bottoms and the
         ' first stone side, so the bedding gets its own closed chain of links.
@@ -450,7 +449,7 @@ Public Class KombinationBordRechteckigRinnstein
             links(3 * anzahlRinnsteine + j + 11) = LinkCollection.Add(harr, "")
         Next
         For j As Byte = 0 To 3
-            Utilities.AddCodeToLink(LinkCollection, links(3 * anzahlRinnsteine + 11 + j).Index, instanceName(9 + j))
+            Utilities.AddCodeToLink(LinkCollection, links(3 * anzahlRinnsteine + 11 + j).Index, linkCodes(9 + j))
         Next
         ' Closes the bedding outline back at the kerb bottom-back corner.
         harr(0) = points(2 * anzahlRinnsteine + 11)

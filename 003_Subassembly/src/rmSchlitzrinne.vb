@@ -78,8 +78,6 @@ Inherits SATemplate
             End If
         Next
 
-        i = 0
-
         For i = 0 To 9
             ParamsString.Add("p" & (i + 1).ToString(), "NONE")
         Next
@@ -96,13 +94,13 @@ Inherits SATemplate
 
         Dim p() As Autodesk.Civil.DatabaseServices.Point
         Dim l() As Autodesk.Civil.DatabaseServices.Link
-        Dim vorgabe_elevations() As String
-        Dim theta_, rinnentiefe, rinnenhoehe, aussenrinnenbreite, innenrinnenbreite, schlitzbreite, utk_höhe, rueck_breite, rueck_versatz, rueck_abtreppung, kante_OK As Double
-        Dim seite, rueckenstuetze_regelquerschnitt, rueckenstuetze_ueberhoehung, rueck_OK As Long
+        Dim l_codes() As String
+        Dim theta_, rinnentiefe, rinnenhoehe, aussenrinnenbreite, innenrinnenbreite, schlitzbreite, utk_höhe, rueck_breite, rueck_versatz, rueck_abtreppung, vorgabequerneigung As Double
+        Dim seite, rueckenstuetze_vorderseite, rueckenstuetze_aussenseite, ueberhoehungsneigungVerwenden As Long
         Dim c_pt As Autodesk.Civil.DatabaseServices.PointCollection
         Dim c_link As Autodesk.Civil.DatabaseServices.LinkCollection
         Dim c_shape As Autodesk.Civil.DatabaseServices.ShapeCollection
-        Dim p_links() As String
+        Dim p_codes() As String
         Dim l_links() As Autodesk.Civil.DatabaseServices.Link
         Dim dval As Double
         Dim hval As Double
@@ -117,7 +115,7 @@ Inherits SATemplate
         Try
             seite = ParamsLong.Value("Side")
         Catch ex As Exception
-            seite = 0
+            seite = seiteDefault
         End Try
 
         seite_ = 1
@@ -150,14 +148,14 @@ Inherits SATemplate
             schlitzbreite = schlitzbreiteDefault
         End Try
         Try
-            rueckenstuetze_regelquerschnitt = ParamsLong.Value("rueckenstuetzeVorderseite")
+            rueckenstuetze_vorderseite = ParamsLong.Value("rueckenstuetzeVorderseite")
         Catch ex As Exception
-            rueckenstuetze_regelquerschnitt = rueckenstuetzeVorderseiteDefault
+            rueckenstuetze_vorderseite = rueckenstuetzeVorderseiteDefault
         End Try
         Try
-            rueckenstuetze_ueberhoehung = ParamsLong.Value("rueckenstuetzeAussenseite")
+            rueckenstuetze_aussenseite = ParamsLong.Value("rueckenstuetzeAussenseite")
         Catch ex As Exception
-            rueckenstuetze_ueberhoehung = rueckenstuetzeAussenseiteDefault
+            rueckenstuetze_aussenseite = rueckenstuetzeAussenseiteDefault
         End Try
         Try
             utk_höhe = ParamsDouble.Value("dickeUnterbeton")
@@ -180,41 +178,39 @@ Inherits SATemplate
             rueck_abtreppung = abtreppungRueckenstuetzeDefault
         End Try
         Try
-            kante_OK = ParamsDouble.Value("vorgabequerneigung")
+            vorgabequerneigung = ParamsDouble.Value("vorgabequerneigung")
         Catch ex As Exception
-            kante_OK = vorgabequerneigungDefault
+            vorgabequerneigung = vorgabequerneigungDefault
         End Try
         Try
-            rueck_OK = ParamsLong.Value("ueberhoehungsneigungVerwenden")
+            ueberhoehungsneigungVerwenden = ParamsLong.Value("ueberhoehungsneigungVerwenden")
         Catch ex As Exception
-            rueck_OK = ueberhoehungsneigungVerwendenDefault
+            ueberhoehungsneigungVerwenden = ueberhoehungsneigungVerwendenDefault
         End Try
 
-        kante_OK = Utilities.GetSlope(seite, rueck_OK, corridorState, kante_OK)
+        vorgabequerneigung = Utilities.GetSlope(seite, ueberhoehungsneigungVerwenden, corridorState, vorgabequerneigung)
 
-        ReDim vorgabe_elevations(8)
-        ReDim p_links(9)
+        ReDim l_codes(8)
+        ReDim p_codes(9)
 
 
         For i = 0 To 8
             Try
-                vorgabe_elevations(i) = ParamsString.Value("l" & (i + 1).ToString())
+                l_codes(i) = ParamsString.Value("l" & (i + 1).ToString())
             Catch ex As Exception
                 If i = 0 Then
-                    vorgabe_elevations(i) = "OK_Rinne,Planung"
+                    l_codes(i) = "OK_Rinne,Planung"
                 Else
-                    vorgabe_elevations(i) = "NONE"
+                    l_codes(i) = "NONE"
                 End If
             End Try
         Next
 
-        i = 0
-
         For i = 0 To 9
             Try
-                p_links(i) = ParamsString.Value("p" & (i + 1).ToString())
+                p_codes(i) = ParamsString.Value("p" & (i + 1).ToString())
             Catch ex As Exception
-                p_links(i) = "NONE"
+                p_codes(i) = "NONE"
             End Try
         Next
 
@@ -282,7 +278,7 @@ Inherits SATemplate
 
         ' Only p1 to p4 get point codes here. p0 and p5 to p18 get none.
         For i = 0 To 3
-            Utilities.AddCodeToPoint(c_pt, p(i + 1).Index, p_links(i))
+            Utilities.AddCodeToPoint(c_pt, p(i + 1).Index, p_codes(i))
         Next
 
         dval = seite_ * (aussenrinnenbreite + schlitzbreite) * 0.5
@@ -313,7 +309,7 @@ Inherits SATemplate
         hval = hval - rueck_abtreppung
         ' A flag of 0 steps the bedding out by rueck_breite. Otherwise dval keeps the 0 set above,
         ' so p20 lies directly below p19.
-        If rueckenstuetze_regelquerschnitt = 0 Then
+        If rueckenstuetze_vorderseite = 0 Then
             dval = -seite_ * rueck_breite
         Else
         End If
@@ -327,21 +323,21 @@ Inherits SATemplate
         hval = -rueck_versatz
         p(24) = c_pt.Add(dval, hval, "")
         hval = hval - rueck_abtreppung
-        If rueckenstuetze_ueberhoehung = 0 Then
+        If rueckenstuetze_aussenseite = 0 Then
             dval = dval + seite_ * rueck_breite
         Else
         End If
         p(23) = c_pt.Add(dval, hval, "")
 
-        ' The bedding base slopes by kante_OK across its full width. With the defaults, the width
-        ' is 0.4 and the slope is -0.025, so p22 lies 0.01 below p21.
-        hval = p(21).Elevation + System.Math.Abs(p(23).Offset - p(20).Offset) * kante_OK
+        ' The bedding base slopes by vorgabequerneigung across its full width. With the defaults,
+        ' the width is 0.4 and the slope is -0.025, so p22 lies 0.01 below p21.
+        hval = p(21).Elevation + System.Math.Abs(p(23).Offset - p(20).Offset) * vorgabequerneigung
         p(22) = c_pt.Add(dval, hval, "")
 
         ' p19 to p24 take point codes p5 to p10, so the ten point-code parameters cover ten
         ' points.
         For i = 19 To 24
-            Utilities.AddCodeToPoint(c_pt, p(i).Index, p_links(i - 15))
+            Utilities.AddCodeToPoint(c_pt, p(i).Index, p_codes(i - 15))
         Next
 
         c_link = corridorState.Links
@@ -365,7 +361,7 @@ Inherits SATemplate
         l(3) = c_link.Add(plink, "")
 
         For k = 0 To 3
-            Utilities.AddCodeToLink(c_link, l(k).Index, vorgabe_elevations(k))
+            Utilities.AddCodeToLink(c_link, l(k).Index, l_codes(k))
         Next
 
         plink(0) = p(4)
@@ -374,7 +370,7 @@ Inherits SATemplate
         l(4) = c_link.Add(plink, "")
 
         ' Both top pieces beside the slot share code l1 with l0.
-        Utilities.AddCodeToLink(c_link, l(4).Index, vorgabe_elevations(0))
+        Utilities.AddCodeToLink(c_link, l(4).Index, l_codes(0))
 
         ' Links 5 to 18 run down one slot wall, around the hollow and up the other wall.
         For i = 5 To 17
@@ -391,7 +387,7 @@ Inherits SATemplate
 
         l(19) = c_link.Add(plink, "")
 
-        Utilities.AddCodeToLink(c_link, l(19).Index, vorgabe_elevations(0))
+        Utilities.AddCodeToLink(c_link, l(19).Index, l_codes(0))
 
         plink(0) = p(19)
         plink(1) = p(20)
@@ -412,7 +408,7 @@ Inherits SATemplate
         ' l20 to l24 take codes l5 to l9. l25 to l27 lie on the channel's own edges and get no
         ' code.
         For i = 0 To 4
-            Utilities.AddCodeToLink(c_link, l(i + 20).Index, vorgabe_elevations(i + 4))
+            Utilities.AddCodeToLink(c_link, l(i + 20).Index, l_codes(i + 4))
         Next
         ' These close the bedding outline through p3 and p2, along the channel's outer wall and
         ' base.
@@ -482,8 +478,6 @@ Inherits SATemplate
                 ParamsString.Add("l" & (counter + 1).ToString(), "NONE")
             End If
         Next
-
-        counter = 0
 
         For counter = 0 To 9
             ParamsString.Add("p" & (counter + 1).ToString(), "NONE")

@@ -196,14 +196,11 @@ Public Class rmBetonmulde
 
         Dim g_winkel As Double  ' Alpha Winkel (falls Bogen)
 
-        delta_x = 0.0F
-        hoehendifferenz = 0.0F
-
-        Dim delta_y As Double
+        Dim schrittweite As Double
         Dim delta_alpha As Double
-        Dim x As Double
-        Dim y As Double
-        Dim r As Double
+        Dim mittelpunkt_x As Double
+        Dim radius As Double
+        Dim mittelpunkt_y As Double
 
         ' Punkt 0 aufnehmen (erster Punkt)
         delta_x = vorzeichen * (muldenbreite - seitenbreite)
@@ -216,42 +213,42 @@ Public Class rmBetonmulde
         If muldentiefe = 0.0F Then
             ' Flat variant: the span is split into 7 equal steps, giving 6 interior points.
             ' With the defaults, 0.34 / 7 ≈ 0.0486.
-            delta_y = (muldenbreite - (2 * seitenbreite)) / 7.0F
+            schrittweite = (muldenbreite - (2 * seitenbreite)) / 7.0F
             For index = 1 To 6
-                delta_x = delta_x - (vorzeichen * delta_y)
+                delta_x = delta_x - (vorzeichen * schrittweite)
                 p(index) = corridorState.Points.Add(delta_x, hoehendifferenz, "")
             Next
         ElseIf muldentiefe <= (muldenbreite / 2.0F) - seitenbreite Then
             ' Circle variant
             ' a
-            x = (muldenbreite * 0.5F)
+            mittelpunkt_x = (muldenbreite * 0.5F)
+            ' Hoehe des Mittelpunkts
+            mittelpunkt_y = ((muldenbreite * 0.5F) - seitenbreite) ^ 2.0F / (2.0F * muldentiefe) - muldentiefe / 2.0F
             ' radius
-            r = ((muldenbreite * 0.5F) - seitenbreite) ^ 2.0F / (2.0F * muldentiefe) - muldentiefe / 2.0F
-            ' y
-            y = r + muldentiefe
+            radius = mittelpunkt_y + muldentiefe
 
             ' Circle variant
-            g_winkel = Math.Acos(((muldenbreite * 0.5F) - seitenbreite) / y)
-            ' y is the circle radius R, and r = R − depth is the height of its centre above
+            g_winkel = Math.Acos(((muldenbreite * 0.5F) - seitenbreite) / radius)
+            ' radius is R, and mittelpunkt_y = R − depth is the height of the centre above
             ' the top line at mid-width. The arc therefore meets height 0 at both rims and
             ' −depth at mid-width. It sweeps from the acos angle to π minus that angle in 7
             ' equal steps. This branch only runs when depth ≤ half-span, so the arc is at most
-            ' a semicircle. With the defaults (half-span 0.17, depth 0.03), r ≈ 0.4667 and R ≈
-            ' 0.4967.
+            ' a semicircle. With the defaults (half-span 0.17, depth 0.03), mittelpunkt_y ≈ 0.4667
+            ' and radius ≈ 0.4967.
             delta_alpha = 2.0F * (Math.PI / 2.0F - g_winkel) / 7.0F
 
             For index = 1 To 6
                 g_winkel = g_winkel + delta_alpha
-                delta_x = vorzeichen * (x + Math.Cos(g_winkel) * y)
-                hoehendifferenz = r - Math.Sin(g_winkel) * y
+                delta_x = vorzeichen * (mittelpunkt_x + Math.Cos(g_winkel) * radius)
+                hoehendifferenz = mittelpunkt_y - Math.Sin(g_winkel) * radius
 
                 p(index) = corridorState.Points.Add(delta_x, hoehendifferenz, "")
             Next
         Else
             ' Parabola variant
-            delta_y = (muldenbreite - (2.0F * seitenbreite)) / 7.0F
+            schrittweite = (muldenbreite - (2.0F * seitenbreite)) / 7.0F
             For index = 1 To 6
-                delta_x = delta_x - (vorzeichen * delta_y)
+                delta_x = delta_x - (vorzeichen * schrittweite)
                 ' On the positive side the numerator factors to 4·depth·(x − s)(x − (W − s)).
                 ' The height is therefore 0 at both rims and −depth at mid-width. Because
                 ' vorzeichen² = 1, the mirrored side gives the same shape.
@@ -371,9 +368,9 @@ Public Class rmBetonmulde
         ' Weg in Blickrichtung
         corridorState.ParamsLong.Add("Side", seiteDefault)
         corridorState.ParamsDouble.Add("muldenhoehe", muldenhoeheDefault)
-        corridorState.ParamsDouble.Add("muldentiefe", 0.03)
+        corridorState.ParamsDouble.Add("muldentiefe", muldentiefeDefault)
         corridorState.ParamsDouble.Add("muldenbreite", muldenbreiteDefault)
-        corridorState.ParamsDouble.Add("seitenbreite", 0.03)
+        corridorState.ParamsDouble.Add("seitenbreite", seitenbreiteDefault)
         corridorState.ParamsDouble.Add("dickeUnterbeton", dickeUnterbetonDefault)
         corridorState.ParamsDouble.Add("vorgabequerneigung", vorgabequerneigungDefault)
         corridorState.ParamsLong.Add("ueberhoehungsneigungVerwenden", ueberhoehungsneigungVerwendenDefault)

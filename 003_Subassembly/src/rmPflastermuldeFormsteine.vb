@@ -84,14 +84,14 @@ Public Class rmPflastermuldeFormsteine
 
             ' Seven link layers l1..l7 and six point codes p1..p6; the fill loops below must use
             ' the same counts.
-            Dim plCommodes(7 - 1) As String                         ' layers for links along the lane pattern
-            Dim plCompoints(5) As String                            ' codes for points
+            Dim plLinkCodes(7 - 1) As String                        ' layers for links along the lane pattern
+            Dim plPointCodes(5) As String                           ' codes for points
 
             ' Parameterzuweisung 1
             Try
                 Seite = .ParamsLong.Value("Side")
             Catch
-                Seite = 0
+                Seite = seiteDefault
             End Try
             Dim sideDirection As Integer = 1
             ' Only 1 mirrors the section to negative x. Any other value, including a failed read,
@@ -105,7 +105,7 @@ Public Class rmPflastermuldeFormsteine
             Try
                 anzahlPflastersteine = .ParamsLong.Value("anzahlPflastersteine")
             Catch
-                anzahlPflastersteine = 3
+                anzahlPflastersteine = anzahlPflastersteineDefault
             End Try
 
             Try
@@ -154,22 +154,22 @@ Public Class rmPflastermuldeFormsteine
             Dim nn As Byte
             For nn = 0 To 7 - 1
                 Try
-                    plCommodes(nn) = .ParamsString.Value("l" & (nn + 1).ToString)
+                    plLinkCodes(nn) = .ParamsString.Value("l" & (nn + 1).ToString)
                 Catch
                     ' Same fallbacks as the registered defaults, so a missing parameter behaves
                     ' like an unedited one.
                     If nn = 0 Then
-                        plCommodes(nn) = "OK_Pflastermulde,Planung"
+                        plLinkCodes(nn) = "OK_Pflastermulde,Planung"
                     Else
-                        plCommodes(nn) = "NONE"
+                        plLinkCodes(nn) = "NONE"
                     End If
                 End Try
             Next
             For nn = 0 To 5
                 Try
-                    plCompoints(nn) = .ParamsString.Value("p" & (nn + 1).ToString)
+                    plPointCodes(nn) = .ParamsString.Value("p" & (nn + 1).ToString)
                 Catch
-                    plCompoints(nn) = "NONE"
+                    plPointCodes(nn) = "NONE"
                 End Try
             Next
             ' Parameterprüfung
@@ -179,7 +179,7 @@ Public Class rmPflastermuldeFormsteine
             If anzahlPflastersteine < 2 Then
                 ' Values below 2 fall back to 3, not 2, so 0, 1 and -1 all end as 3 stones. Two is
                 ' the least count because both outer stones are always drawn.
-                anzahlPflastersteine = 3
+                anzahlPflastersteine = anzahlPflastersteineDefault
             End If
             If steinhoeheMittig = 0 Then
                 steinhoeheMittig = steinhoeheMittigDefault
@@ -233,14 +233,14 @@ Public Class rmPflastermuldeFormsteine
             plPts(0) = mePts.Add(lePtX, lePtY, "")                          ' Start
             plPts(1) = mePts.Add(lePtX, lePtYUnten, "")                     ' Start Unterkante
             For meIx = 0 To 1
-                Utilities.AddCodeToPoint(mePts, plPts(meIx).Index, plCompoints(meIx))
+                Utilities.AddCodeToPoint(mePts, plPts(meIx).Index, plPointCodes(meIx))
             Next
             '   Anfang Mitte links oben
             '   Anfang Mitte links unten
             lePtX = sideDirection * steinbreiteAussen
             'lePtY It works better for the Slope-view - also the Slope-auditing
             '   is based on the absolute y-value!
-            lePtY = -CDbl(steinhoeheAussen) + CDbl(steinhoeheMittig)
+            lePtY = -steinhoeheAussen + steinhoeheMittig
             ' Inner stone tops sit steinhoeheMittig above the common bottom at -steinhoeheAussen,
             ' so the trough is steinhoeheAussen minus steinhoeheMittig deep. Defaults give 0.12 -
             ' 0.1 = 0.02, and the outer stones slope from there up to y = 0.
@@ -248,25 +248,25 @@ Public Class rmPflastermuldeFormsteine
             plPts(3) = mePts.Add(lePtX, lePtYUnten, "")
             '   LOOP{
             For stIx As Long = 1 To anzahlPflastersteine - 2
-                lePtX += CDbl(sideDirection) * steinbreiteInnen
+                lePtX += sideDirection * steinbreiteInnen
                 plPts(2 * stIx + 2) = mePts.Add(lePtX, lePtY, "")
                 plPts(2 * stIx + 3) = mePts.Add(lePtX, lePtYUnten, "")
             Next
             '   Mitte unten rechts oben
             '   Mitte unten rechts unten
-            lePtX += CDbl(sideDirection) * steinbreiteAussen
+            lePtX += sideDirection * steinbreiteAussen
             lePtY = 0
             plPts(2 * anzahlPflastersteine) = mePts.Add(lePtX, lePtY, "")
             plPts(2 * anzahlPflastersteine + 1) = mePts.Add(lePtX, lePtYUnten, "")
             For ptIx As Integer = 0 To 1
                 ' Point codes are applied crosswise: p4 goes to the far top point and p3 to the
                 ' far bottom point.
-                Utilities.AddCodeToPoint(mePts, plPts(2 * anzahlPflastersteine + ptIx).Index, plCompoints(3 - ptIx))
+                Utilities.AddCodeToPoint(mePts, plPts(2 * anzahlPflastersteine + ptIx).Index, plPointCodes(3 - ptIx))
             Next
 
             '   Außenkante rechts unten
             lePtX = 0
-            lePtY = -CDbl(steinhoeheAussen) - CDbl(dickeUnterbeton)
+            lePtY = -steinhoeheAussen - dickeUnterbeton
             plPts(2 * anzahlPflastersteine + 2) = mePts.Add(lePtX, lePtY, "")
             lePtX = plPts(2 * anzahlPflastersteine).Offset                          ' abhängig von seitenRichtung!
             ' sideDirection times the mirrored x gives the positive gutter width, so the bed
@@ -277,7 +277,7 @@ Public Class rmPflastermuldeFormsteine
             '   Außenkante rechts oben (implizit)
             For ptIx As Integer = 2 To 3
                 ' Surface-Layer nur bis Links unten berücksichtigen!
-                Utilities.AddCodeToPoint(mePts, plPts(2 * anzahlPflastersteine + ptIx).Index, plCompoints(ptIx + 2))
+                Utilities.AddCodeToPoint(mePts, plPts(2 * anzahlPflastersteine + ptIx).Index, plPointCodes(ptIx + 2))
             Next
             ' Linkcode
             Dim meLk As LinkCollection = .Links
@@ -290,7 +290,7 @@ Public Class rmPflastermuldeFormsteine
                 plPtsL(0) = plPts(2 * stIx)
                 plPtsL(1) = plPts(2 * stIx - 2)
                 plLks(stIx - 1) = meLk.Add(plPtsL, "")
-                Utilities.AddCodeToLink(meLk, plLks(stIx - 1).Index, plCommodes(0))
+                Utilities.AddCodeToLink(meLk, plLks(stIx - 1).Index, plLinkCodes(0))
             Next
             '   Mitte links Oberkante
             '   Mitte öffentliche Fläche Oberkante
@@ -298,7 +298,7 @@ Public Class rmPflastermuldeFormsteine
                 plPtsL(0) = plPts(2 * stIx - 1)
                 plPtsL(1) = plPts(2 * stIx + 1)
                 plLks(stIx + anzahlPflastersteine - 1) = meLk.Add(plPtsL, "")
-                Utilities.AddCodeToLink(meLk, plLks(stIx + anzahlPflastersteine - 1).Index, plCommodes(2))
+                Utilities.AddCodeToLink(meLk, plLks(stIx + anzahlPflastersteine - 1).Index, plLinkCodes(2))
             Next
             '   Links unten
             plPtsL(0) = plPts(0)
@@ -306,7 +306,7 @@ Public Class rmPflastermuldeFormsteine
             ' The outer edge takes index 2n, the joints 2n+1 to 3n-1, and the far edge 3n, so the
             ' verticals stay contiguous. The stone shapes rely on this order of adding.
             plLks(2 * anzahlPflastersteine) = meLk.Add(plPtsL, "")
-            Utilities.AddCodeToLink(meLk, plLks(2 * anzahlPflastersteine).Index, plCommodes(1))
+            Utilities.AddCodeToLink(meLk, plLks(2 * anzahlPflastersteine).Index, plLinkCodes(1))
             '   Mitte öffentliche Fläche Unterkante
             For stIx As Long = 1 To anzahlPflastersteine - 1
                 plPtsL(0) = plPts(2 * stIx)
@@ -332,7 +332,7 @@ Public Class rmPflastermuldeFormsteine
             ' l4 to l7 go, in that order, to the far edge, the bed's near side, its bottom and its
             ' far side. Joints and the top of the bed get no link code.
             For meIx = 0 To 3
-                Utilities.AddCodeToLink(meLk, plLks(3 * anzahlPflastersteine + meIx).Index, plCommodes(meIx + 3))
+                Utilities.AddCodeToLink(meLk, plLks(3 * anzahlPflastersteine + meIx).Index, plLinkCodes(meIx + 3))
             Next
             plPtsL(0) = plPts(1 + 2 * anzahlPflastersteine)
             plPtsL(1) = plPts(1)

@@ -90,15 +90,15 @@ Public Class rmPflastermuldeRechteckpflaster
     Protected Overrides Sub DrawImplement(ByVal corridorState As CorridorState)
 
         With corridorState
-            Dim iOb As Long
+            Dim seite As Long
             Try
-                iOb = .ParamsLong.Value("Side")
+                seite = .ParamsLong.Value("Side")
             Catch
-                iOb = 0
+                seite = seiteDefault
             End Try
             Dim factor As Double = 1 'factor für offset
             ' Only Side = 1 mirrors the geometry. Any other value keeps factor 1.
-            If iOb = 1 Then
+            If seite = 1 Then
                 factor = -1
             Else
                 factor = 1
@@ -109,13 +109,13 @@ Public Class rmPflastermuldeRechteckpflaster
             Try
                 anzahlPflastersteine = .ParamsLong.Value("anzahlPflastersteine")
             Catch
-                anzahlPflastersteine = 5
+                anzahlPflastersteine = anzahlPflastersteineDefault
             End Try
             Dim pflastersteinhoehe As Double
             Try
                 pflastersteinhoehe = .ParamsDouble.Value("pflastersteinhoehe")
             Catch
-                pflastersteinhoehe = 0.1
+                pflastersteinhoehe = pflastersteinhoeheDefault
             End Try
             Dim muldentiefe As Double
             Try
@@ -128,7 +128,7 @@ Public Class rmPflastermuldeRechteckpflaster
             Try
                 pflastersteinbreite = .ParamsDouble.Value("pflastersteinbreite")
             Catch
-                pflastersteinbreite = 0.1
+                pflastersteinbreite = pflastersteinbreiteDefault
             End Try
             Dim dickeUnterbeton As Double
             Try
@@ -146,10 +146,10 @@ Public Class rmPflastermuldeRechteckpflaster
             Try
                 ueberhoehungsneigungVerwenden = .ParamsLong.Value("ueberhoehungsneigungVerwenden")
             Catch
-                ueberhoehungsneigungVerwenden = 0
+                ueberhoehungsneigungVerwenden = ueberhoehungsneigungVerwendenDefault
             End Try
             'Slope for superelevation
-            vorgabequerneigung = Utilities.GetSlope(iOb, ueberhoehungsneigungVerwenden, corridorState, vorgabequerneigung)
+            vorgabequerneigung = Utilities.GetSlope(seite, ueberhoehungsneigungVerwenden, corridorState, vorgabequerneigung)
 
             ' The fallbacks match the registered defaults: l1 holds the surface codes and l2 to l4
             ' are NONE.
@@ -245,11 +245,11 @@ Public Class rmPflastermuldeRechteckpflaster
                 Next
             Else
 
-                Dim differenzInnerePflasterMarke As Double
-                Dim differenzInnerePflasterMarkeOld As Double
+                Dim obereGrenze As Double
+                Dim untereGrenze As Double
 
-                differenzInnerePflasterMarke = anzahlPflastersteine * pflastersteinbreite
-                differenzInnerePflasterMarkeOld = 0
+                obereGrenze = anzahlPflastersteine * pflastersteinbreite
+                untereGrenze = 0
                 ' Twenty halvings inside (0, n·b) leave a step of n·b/2^21. With the defaults,
                 ' 0.5/2^21 is about 2.4e-7.
                 For iter As Byte = 1 To 20
@@ -259,11 +259,11 @@ Public Class rmPflastermuldeRechteckpflaster
                     ' half-angle is 2·atan(2d/m). A positive difference moves m up, otherwise
                     ' down.
                     If (-innerePflasterMarke ^ 2 / (4 * muldentiefe)) - muldentiefe + (pflastersteinbreite / Sin((2 / anzahlPflastersteine * Atan((2 * muldentiefe / innerePflasterMarke))))) > 0 Then
-                        differenzInnerePflasterMarkeOld = innerePflasterMarke
-                        innerePflasterMarke = (differenzInnerePflasterMarke + innerePflasterMarke) / 2
+                        untereGrenze = innerePflasterMarke
+                        innerePflasterMarke = (obereGrenze + innerePflasterMarke) / 2
                     Else
-                        differenzInnerePflasterMarke = innerePflasterMarke
-                        innerePflasterMarke = (differenzInnerePflasterMarkeOld + innerePflasterMarke) / 2
+                        obereGrenze = innerePflasterMarke
+                        innerePflasterMarke = (untereGrenze + innerePflasterMarke) / 2
                     End If
                 Next
                 Dim mittelpunktOrdinate As Double

@@ -198,7 +198,7 @@ Public Class rmRinnstein
         If (anzahlRinnsteine < 0) Then anzahlRinnsteine = -anzahlRinnsteine
         ' Zero or negative counts become at least one stone, because every array below is sized
         ' from n.
-        If (anzahlRinnsteine = 0) Then anzahlRinnsteine = 1
+        If (anzahlRinnsteine = 0) Then anzahlRinnsteine = anzahlRinnsteineDefault
         If (rinnsteinHoehe = 0) Then rinnsteinHoehe = rinnsteinhoeheDefault
         If (rinnsteinHoehe < 0) Then rinnsteinHoehe = -rinnsteinHoehe
         If (rinnsteinBreite = 0) Then rinnsteinBreite = rinnsteinbreiteDefault

@@ -295,95 +295,95 @@ Public Class rmEntwaesserungsrinne
 
             With pointCollection
 
-                Dim leftSide As Double
-                Dim bottomLevel As Double
+                Dim offset As Double
+                Dim elevation As Double
 
-                leftSide = 0
-                bottomLevel = 0
+                offset = 0
+                elevation = 0
 
                 ' p(0)..p(9) are points 01..10 of the sketch above. p(10)..p(20) outline the cover
                 ' and the trough.
                 Dim p(20) As Autodesk.Civil.DatabaseServices.Point
 
                 ' punkte seite links oben
-                p(0) = .Add(leftSide, bottomLevel, "")
+                p(0) = .Add(offset, elevation, "")
 
                 ' punkte 1. strich
-                bottomLevel = -rinnenhoehe
-                p(1) = .Add(leftSide, bottomLevel, "")
+                elevation = -rinnenhoehe
+                p(1) = .Add(offset, elevation, "")
 
                 ' p(2) and p(3) lie on the outer face. Later code reads p(3).Offset as that face.
-                leftSide = sideFactor * rinnenbreiteAussen
-                p(2) = .Add(leftSide, bottomLevel, "")
+                offset = sideFactor * rinnenbreiteAussen
+                p(2) = .Add(offset, elevation, "")
 
                 ' punkte 2. strich
-                bottomLevel = 0
-                p(3) = .Add(leftSide, bottomLevel, "")
+                elevation = 0
+                p(3) = .Add(offset, elevation, "")
 
                 ' punkte 3. strich
-                leftSide = 0
-                bottomLevel = -versatzRueckenstuetze
-                p(4) = .Add(leftSide, bottomLevel, "")
-                bottomLevel -= abtreppungRueckenstuetze
+                offset = 0
+                elevation = -versatzRueckenstuetze
+                p(4) = .Add(offset, elevation, "")
+                elevation -= abtreppungRueckenstuetze
                 ' A value of 0 draws the support, moving p(5) outward by breiteRueckenstuetze
                 ' behind offset 0. Any other value keeps p(5) on the inner face.
                 If rueckenstuetzeVorderseite = 0 Then
-                    leftSide = -sideFactor * breiteRueckenstuetze
+                    offset = -sideFactor * breiteRueckenstuetze
                 End If
-                p(5) = .Add(leftSide, bottomLevel, "")
+                p(5) = .Add(offset, elevation, "")
 
                 ' punkte 4. strich
-                bottomLevel = -rinnenhoehe - dickeUnterbeton
+                elevation = -rinnenhoehe - dickeUnterbeton
                 ' The base bottom starts directly below p(5), so it includes the support width
                 ' when one is drawn.
-                p(6) = .Add(leftSide, bottomLevel, "")
+                p(6) = .Add(offset, elevation, "")
 
                 ' punkte anderer teil 3. strich
-                leftSide = p(3).Offset
-                bottomLevel = -versatzRueckenstuetze
-                p(9) = .Add(leftSide, bottomLevel, "")
-                bottomLevel -= abtreppungRueckenstuetze
+                offset = p(3).Offset
+                elevation = -versatzRueckenstuetze
+                p(9) = .Add(offset, elevation, "")
+                elevation -= abtreppungRueckenstuetze
                 ' Same rule as the inner support: 0 draws it, and it extends breiteRueckenstuetze
                 ' beyond the outer face.
                 If rueckenstuetzeAussenseite = 0 Then
-                    leftSide += sideFactor * breiteRueckenstuetze
+                    offset += sideFactor * breiteRueckenstuetze
                 End If
-                p(8) = .Add(leftSide, bottomLevel, "")
+                p(8) = .Add(offset, elevation, "")
 
                 ' punkte anderer teil 4. strich
-                bottomLevel = p(6).Elevation + Math.Abs(p(8).Offset - p(5).Offset) * vorgabequerneigung
-                p(7) = .Add(leftSide, bottomLevel, "")
+                elevation = p(6).Elevation + Math.Abs(p(8).Offset - p(5).Offset) * vorgabequerneigung
+                p(7) = .Add(offset, elevation, "")
 
                 ' punkt 10
-                leftSide = 0
-                bottomLevel = -hoeheAbdeckung
-                p(10) = .Add(leftSide, bottomLevel, "")
+                offset = 0
+                elevation = -hoeheAbdeckung
+                p(10) = .Add(offset, elevation, "")
 
                 ' punkt 11
-                leftSide = sideFactor * (rinnenbreiteAussen - rinnenbreiteInnen) * 0.5
-                p(11) = .Add(leftSide, bottomLevel, "")
+                offset = sideFactor * (rinnenbreiteAussen - rinnenbreiteInnen) * 0.5
+                p(11) = .Add(offset, elevation, "")
 
                 ' punkte halbkreis
-                Dim leftSide0 = sideFactor * rinnenbreiteAussen * 0.5
-                Dim bottomLevel0 = -rinnentiefe + rinnenbreiteInnen * 0.5
+                Dim offset0 = sideFactor * rinnenbreiteAussen * 0.5
+                Dim elevation0 = -rinnentiefe + rinnenbreiteInnen * 0.5
 
                 ' Seven points at 30 degree steps from wall to wall. At i = 3 the elevation
                 ' reaches -rinnentiefe.
                 For i As Byte = 0 To 6
-                    leftSide = leftSide0 - sideFactor * Math.Cos(i * Math.PI / 6) * rinnenbreiteInnen * 0.5
-                    bottomLevel = bottomLevel0 - Math.Sin(i * Math.PI / 6) * rinnenbreiteInnen * 0.5
-                    p(12 + i) = .Add(leftSide, bottomLevel, "")
+                    offset = offset0 - sideFactor * Math.Cos(i * Math.PI / 6) * rinnenbreiteInnen * 0.5
+                    elevation = elevation0 - Math.Sin(i * Math.PI / 6) * rinnenbreiteInnen * 0.5
+                    p(12 + i) = .Add(offset, elevation, "")
                 Next i
 
                 ' punkt 20
-                bottomLevel = -hoeheAbdeckung
+                elevation = -hoeheAbdeckung
                 ' Reuses the offset of the last arc point, so the outer trough wall rises
                 ' vertically to the cover.
-                p(19) = .Add(leftSide, bottomLevel, "")
+                p(19) = .Add(offset, elevation, "")
 
                 ' punkt 21
-                leftSide = sideFactor * rinnenbreiteAussen
-                p(20) = .Add(leftSide, bottomLevel, "")
+                offset = sideFactor * rinnenbreiteAussen
+                p(20) = .Add(offset, elevation, "")
 
 
                 ' punkt-codes eintragen

@@ -35,11 +35,8 @@ Public Class bordsteinRechteckig
         With corridorState.ParamsDouble
             'Werte bei Null bis Prob. auf Null setzen, damit Defaults in System weitergegeben werden
             .Add("bordhoehe", bordhoeheDefault)
-            ' These literals equal auftrittshoeheDefault and bordbreiteDefault but are not tied to
-            ' them. A changed constant must also be changed here and at the matching literals in
-            ' DrawImplement.
-            .Add("auftrittshoehe", 0.03)
-            .Add("bordbreite", 0.1)
+            .Add("auftrittshoehe", auftrittshoeheDefault)
+            .Add("bordbreite", bordbreiteDefault)
             .Add("dickeUnterbeton", dickeUnterbetonDefault)
             .Add("breiteRueckenstuetze", breiteRueckenstuetzeDefault)
             .Add("versatzRueckenstuetze", versatzRueckenstuetzeDefault)
@@ -105,7 +102,7 @@ Public Class bordsteinRechteckig
         Try
             auftrittshoehe = prgDouble.Value("auftrittshoehe")
         Catch
-            auftrittshoehe = 0.03
+            auftrittshoehe = auftrittshoeheDefault
         End Try
 
         Dim bordbreite As Double
@@ -113,7 +110,7 @@ Public Class bordsteinRechteckig
         Try
             bordbreite = prgDouble.Value("bordbreite")
         Catch
-            bordbreite = 0.1
+            bordbreite = bordbreiteDefault
         End Try
         Dim dickeUnterbeton As Double
         Try
@@ -125,7 +122,7 @@ Public Class bordsteinRechteckig
         Try
             breiteRueckenstuetze = prgDouble.Value("breiteRueckenstuetze")
         Catch
-            breiteRueckenstuetze = 0.1
+            breiteRueckenstuetze = breiteRueckenstuetzeDefault
         End Try
 
         Dim versatzRueckenstuetze As Double
@@ -140,7 +137,7 @@ Public Class bordsteinRechteckig
         Try
             abtreppungRueckenstuetze = prgDouble.Value("abtreppungRueckenstuetze")
         Catch
-            abtreppungRueckenstuetze = 0.03
+            abtreppungRueckenstuetze = abtreppungRueckenstuetzeDefault
         End Try
 
         Dim vorgabequerneigung As Double
@@ -162,22 +159,22 @@ Public Class bordsteinRechteckig
         '[] Defaultwerte -------------------------------------------------------------------------------------------------------
         If bordhoehe = 0 Then bordhoehe = bordhoeheDefault
         If bordhoehe < 0 Then bordhoehe = -bordhoehe
-        If auftrittshoehe = 0 Then auftrittshoehe = 0.03
+        If auftrittshoehe = 0 Then auftrittshoehe = auftrittshoeheDefault
         If auftrittshoehe < 0 Then auftrittshoehe = -auftrittshoehe
         ' The 1 mm margin keeps the stone bottom below the origin. With bordhoehe 0.25, an input
         ' of 0.3 becomes 0.249, giving pT(1).y = -0.001.
         If auftrittshoehe >= bordhoehe Then auftrittshoehe = bordhoehe - 0.001
-        If bordbreite = 0 Then bordbreite = 0.1
+        If bordbreite = 0 Then bordbreite = bordbreiteDefault
         If bordbreite < 0 Then bordbreite = -bordbreite
-        If dickeUnterbeton = 0 Then dickeUnterbeton = 0.2
+        If dickeUnterbeton = 0 Then dickeUnterbeton = dickeUnterbetonDefault
         If dickeUnterbeton < 0 Then dickeUnterbeton = -dickeUnterbeton
-        If breiteRueckenstuetze = 0 Then breiteRueckenstuetze = 0.1
+        If breiteRueckenstuetze = 0 Then breiteRueckenstuetze = breiteRueckenstuetzeDefault
         If breiteRueckenstuetze < 0 Then breiteRueckenstuetze = -breiteRueckenstuetze
         If versatzRueckenstuetze = 0 Then versatzRueckenstuetze = versatzRueckenstuetzeDefault
         If versatzRueckenstuetze < 0 Then versatzRueckenstuetze = -versatzRueckenstuetze
         ' This keeps the back support joint pT(7) above the stone bottom pT(2).
         If versatzRueckenstuetze >= bordhoehe Then versatzRueckenstuetze = bordhoehe - 0.001
-        If abtreppungRueckenstuetze = 0 Then abtreppungRueckenstuetze = 0.03
+        If abtreppungRueckenstuetze = 0 Then abtreppungRueckenstuetze = abtreppungRueckenstuetzeDefault
         If abtreppungRueckenstuetze < 0 Then abtreppungRueckenstuetze = -abtreppungRueckenstuetze
         ' This relies on versatzRueckenstuetze being clamped already. With the defaults 0.25 and
         ' 0.09, 0.16 remains, and an input of 0.2 becomes 0.159. This keeps pT(6) above the stone
@@ -270,20 +267,19 @@ Public Class bordsteinRechteckig
 
         '[] Alte Variablenwerte löschen und neue schreiben -------------------------------------------------------------------------
         With corridorState.ParamsLong
-            ' This list must stay in step with GetInputParametersImplement, including the literals
-            ' that stand for the constants.
+            ' This list must stay in step with GetInputParametersImplement.
             .Add("Side", seiteDefault)
         End With
 
         With corridorState.ParamsDouble
             'Werte bei Null bis Prob. auf Null setzen, damit Defaults in System weitergegeben werden
             .Add("bordhoehe", bordhoeheDefault)
-            .Add("auftrittshoehe", 0.03)
-            .Add("bordbreite", 0.1)
+            .Add("auftrittshoehe", auftrittshoeheDefault)
+            .Add("bordbreite", bordbreiteDefault)
             .Add("dickeUnterbeton", dickeUnterbetonDefault)
-            .Add("breiteRueckenstuetze", 0.1)
+            .Add("breiteRueckenstuetze", breiteRueckenstuetzeDefault)
             .Add("versatzRueckenstuetze", versatzRueckenstuetzeDefault)
-            .Add("abtreppungRueckenstuetze", 0.03)
+            .Add("abtreppungRueckenstuetze", abtreppungRueckenstuetzeDefault)
             .Add("vorgabequerneigung", vorgabequerneigungDefault)
         End With
 

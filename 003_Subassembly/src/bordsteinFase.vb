@@ -257,41 +257,41 @@ Public Class bordsteinFase
         '[] Links zeichnen ---------------------------------------------------------------------------------------------------------
         '[][] Linkdefinitionen 
         Dim links As LinkCollection = corridorState.Links
-        Dim concretePoints(1) As Autodesk.Civil.DatabaseServices.Point
-        Dim plinks(4) As Autodesk.Civil.DatabaseServices.Link
-        Dim minks(5) As Autodesk.Civil.DatabaseServices.Link
+        Dim linksSeite(4) As Autodesk.Civil.DatabaseServices.Link
+        Dim rechtsSeite(5) As Autodesk.Civil.DatabaseServices.Link
 
         '[][] Linken Seite zeichnen 
-        Dim l As Byte = 0
+        Dim l As Byte
         ' The stone ring runs pT(4), pT(0), pT(1), pT(2), pT(3) and back to pT(4). l1 codes the
         ' top pT(4)-pT(0), so the default code in l2 lands on the chamfer pT(0)-pT(1).
-        plinks(0) = links.Add(pT(4), pT(0), "")
+        linksSeite(0) = links.Add(pT(4), pT(0), "")
         For l = 0 To 3
-            plinks(l + 1) = links.Add(pT(l), pT(l + 1), "") 'Verbinde Punkt i mit i + 1 in i = 0 .. 3
+            linksSeite(l + 1) = links.Add(pT(l), pT(l + 1), "") 'Verbinde Punkt i mit i + 1 in i = 0 .. 3
         Next
 
         For i = 0 To 4
-            Utilities.AddCodeToLink(links, plinks(i).Index, linkCodes(i))
+            Utilities.AddCodeToLink(links, linksSeite(i).Index, linkCodes(i))
         Next
 
         '[][] Rechte Seite zeichnen 
-        minks(0) = links.Add(pT(2), pT(5), "")
-        minks(1) = links.Add(pT(5), pT(6), "")
-        minks(2) = links.Add(pT(6), pT(7), "")
-        minks(3) = links.Add(pT(7), pT(8), "")
+        rechtsSeite(0) = links.Add(pT(2), pT(5), "")
+        rechtsSeite(1) = links.Add(pT(5), pT(6), "")
+        rechtsSeite(2) = links.Add(pT(6), pT(7), "")
+        rechtsSeite(3) = links.Add(pT(7), pT(8), "")
 
         For i = 0 To 3
-            Utilities.AddCodeToLink(links, minks(i).Index, linkCodes(i + 5))
+            Utilities.AddCodeToLink(links, rechtsSeite(i).Index, linkCodes(i + 5))
         Next
-        ' These two closing links take no code, because l6 to l9 only cover minks(0) to minks(3).
-        minks(4) = links.Add(pT(8), pT(3), "")
-        minks(5) = links.Add(pT(3), pT(2), "")
+        ' These two closing links take no code, because l6 to l9 only cover rechtsSeite(0) to
+        ' rechtsSeite(3).
+        rechtsSeite(4) = links.Add(pT(8), pT(3), "")
+        rechtsSeite(5) = links.Add(pT(3), pT(2), "")
 
         '[] Shapes zeichnen --------------------------------------------------------------------------------------------------------
         Dim shapes As ShapeCollection = corridorState.Shapes
         ' Each shape takes a link array that closes into a ring in point order.
-        shapes.Add(plinks, prgString.Value("s1"))
-        shapes.Add(minks, prgString.Value("s2"))
+        shapes.Add(linksSeite, prgString.Value("s1"))
+        shapes.Add(rechtsSeite, prgString.Value("s2"))
 
         '[] Alte Variablenwerte löschen und neue schreiben -------------------------------------------------------------------------
         With corridorState.ParamsLong

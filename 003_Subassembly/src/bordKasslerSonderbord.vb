@@ -256,7 +256,7 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         Dim versatzRueckenstuetze As Double
         Dim abtreppungRueckenstuetze As Double
         Dim vorgabequerneigung As Double
-        Dim ueberhoehungsneigung As Long
+        Dim ueberhoehungsneigungVerwenden As Long
 
         Try
             dickeUnterbeton = doubleParams.Value("dickeUnterbeton")
@@ -288,16 +288,16 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         End Try
 
         Try
-            ueberhoehungsneigung = longParams.Value("ueberhoehungsneigungVerwenden")
+            ueberhoehungsneigungVerwenden = longParams.Value("ueberhoehungsneigungVerwenden")
         Catch
-            ueberhoehungsneigung = ueberhoehungsneigungVerwendenDefault
+            ueberhoehungsneigungVerwenden = ueberhoehungsneigungVerwendenDefault
         End Try
 
         ' The returned value, not the entered one, sets the fall of the Unterbeton bottom.
-        vorgabequerneigung = Utilities.GetSlope(side, ueberhoehungsneigung, corridorState, vorgabequerneigung)
+        vorgabequerneigung = Utilities.GetSlope(side, ueberhoehungsneigungVerwenden, corridorState, vorgabequerneigung)
 
         Dim codes(11) As String
-        Dim componentnames(11) As String
+        Dim pointCodes(11) As String
         Dim index As Byte
 
         For index = 0 To 11
@@ -313,9 +313,9 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
                 End If
             End Try
             Try
-                componentnames(index) = stringParams.Value("p" & (index + 1).ToString)
+                pointCodes(index) = stringParams.Value("p" & (index + 1).ToString)
             Catch
-                componentnames(index) = "NONE"
+                pointCodes(index) = "NONE"
             End Try
         Next
 
@@ -372,12 +372,12 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         x = 0
         y = 0
         Pkt(0) = points.Add(x, y, "")
-        Utilities.AddCodeToPoint(points, Pkt(0).Index, componentnames(4))
+        Utilities.AddCodeToPoint(points, Pkt(0).Index, pointCodes(4))
 
         'Punkt 1: Ende der Anlaufbreite
         x = z * vBB3
         Pkt(1) = points.Add(x, y, "")
-        Utilities.AddCodeToPoint(points, Pkt(1).Index, componentnames(3))
+        Utilities.AddCodeToPoint(points, Pkt(1).Index, pointCodes(3))
         'Mittelpunkt des oberen Kreisbogens VBR1
         Dim zx As Double
         Dim zy As Double
@@ -425,7 +425,7 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
 
         'Endpunkt des Kreisbogens VBR2
         Pkt(6) = points.Add(z * x, y, "")
-        Utilities.AddCodeToPoint(points, Pkt(6).Index, componentnames(2))
+        Utilities.AddCodeToPoint(points, Pkt(6).Index, pointCodes(2))
 
         'Pkt 2..5: Punkte des Kreisbogens von Pkt 1 nach Pkt 6
         ' Winkelschritt
@@ -441,7 +441,7 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         x = z * (zx - dx)
         y = zy - dy
         Pkt(7) = points.Add(x, y, "")
-        Utilities.AddCodeToPoint(points, Pkt(7).Index, componentnames(1))
+        Utilities.AddCodeToPoint(points, Pkt(7).Index, pointCodes(1))
 
         'Pkt 8..11: Punkte des Kreisbogens von Pkt 7 nach 12
         ' Winkelschritt
@@ -457,7 +457,7 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         x = z * zx
         y = FDNetto
         Pkt(12) = points.Add(x, y, "")
-        Utilities.AddCodeToPoint(points, Pkt(12).Index, componentnames(0))
+        Utilities.AddCodeToPoint(points, Pkt(12).Index, pointCodes(0))
 
         'Punkt 13: äußerste Ecke oben
         x = z * vBB1
@@ -477,7 +477,7 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
             ' Pkt 13, 14 and 15 take p8, p7 and p6. Together with the single codes above and the
             ' Unterbeton loop, each of p1 to p12 tags exactly one point, and Pkt 2–5 and 8–11 stay
             ' uncoded.
-            Utilities.AddCodeToPoint(points, Pkt(index).Index, componentnames(20 - index))
+            Utilities.AddCodeToPoint(points, Pkt(index).Index, pointCodes(20 - index))
         Next
 
         '###############
@@ -510,7 +510,7 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         'Codierung der Unterbeton-Punkte
         For index = 16 To 19
             ' Pkt 16 to 19 take p9 to p12.
-            Utilities.AddCodeToPoint(points, Pkt(index).Index, componentnames(index - 8))
+            Utilities.AddCodeToPoint(points, Pkt(index).Index, pointCodes(index - 8))
         Next
 
         'Links, die in Shapes zusammengefaßt werden (Konturverlauf)

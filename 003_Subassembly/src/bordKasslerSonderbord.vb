@@ -366,7 +366,6 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         Dim y As Double
         Dim h As Double
         Dim d As Double
-        Dim t As Double
 
         'Punkt 0: Vorderkante am Anlauf
         x = 0
@@ -384,7 +383,6 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         'Mittelpunkt des unteren Kreisbogens VBR2
         Dim Ax As Double
         Dim Ay As Double
-        Dim M1y As Double
         Dim M2x As Double
         Dim M2y As Double
         Dim dx As Double
@@ -396,21 +394,19 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         ' Hilfswerte
         zx = 0.15000000000000002
         zy = FDNetto - vBR1
-        t = vBR1
         ' A is the lower arc centre, one radius above P0's level, so this arc touches y = 0 at Pkt
         ' 1.
         Ax = vBB3
         Ay = vBR2
-        M1y = vBR2
         ' d is the distance between the lower arc centre A (Ax, Ay) and the upper arc centre (zx,
         ' zy). The next steps find point P at distance vBR2 + vBR1 from A, with AP at right angles
         ' to the line from P to the upper centre. h is first the projection of AP onto the centre
         ' line, M2 its foot, then the sideways offset.
         d = Math.Sqrt(Math.Pow(Ax - zx, 2) + Math.Pow(Ay - zy, 2))
-        h = Math.Pow(M1y + t, 2) / d
+        h = Math.Pow(vBR2 + vBR1, 2) / d
         M2x = Ax + h / d * (zx - Ax)
         M2y = Ay + h / d * (zy - Ay)
-        h = Math.Sqrt(Math.Pow(M1y + t, 2) - Math.Pow(h, 2))
+        h = Math.Sqrt(Math.Pow(vBR2 + vBR1, 2) - Math.Pow(h, 2))
         x = M2x + h / d * (zy - Ay)
         y = M2y + h / d * (Ax - zx)
         ' Pulling P back toward A by vBR1 gives Pkt 6 on the lower arc. Shifting the upper centre
@@ -418,8 +414,8 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         ' touching the lower arc from one side and the upper arc from the other, so the flank Pkt
         ' 6–7 meets both arcs without a kink. Example with auftrittshoehe 1 (FDNetto 0.18): d ≈
         ' 0.1421, P ≈ (0.1282, 0.0572), Pkt 6 ≈ (0.1135, 0.0602), Pkt 7 ≈ (0.1353, 0.1680).
-        dx = t * (x - Ax) / (t + M1y)
-        dy = t * (y - Ay) / (t + M1y)
+        dx = vBR1 * (x - Ax) / (vBR1 + vBR2)
+        dy = vBR1 * (y - Ay) / (vBR1 + vBR2)
         x = x - dx
         y = y - dy
 
@@ -432,8 +428,8 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         alpha = Math.Asin((x - Ax) / vBR2) / 5
         Dim j As Byte
         For j = 1 To 4
-            x = z * (Ax + M1y * Math.Sin(j * alpha))
-            y = Ay - M1y * Math.Cos(j * alpha)
+            x = z * (Ax + vBR2 * Math.Sin(j * alpha))
+            y = Ay - vBR2 * Math.Cos(j * alpha)
             Pkt(j + 1) = points.Add(x, y, "")
         Next
 
@@ -449,8 +445,8 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         Dim i As SByte
         ' Counting down fills Pkt 8 to 11 in order from Pkt 7 toward Pkt 12, so i = 4 gives Pkt 8.
         For i = 4 To 1 Step -1
-            x = z * (zx - t * Math.Sin(i * alpha))
-            y = zy + t * Math.Cos(i * alpha)
+            x = z * (zx - vBR1 * Math.Sin(i * alpha))
+            y = zy + vBR1 * Math.Cos(i * alpha)
             Pkt(12 - i) = points.Add(x, y, "")
         Next
         'Punkt 12: Ende des Kreisbogens VBR1 an der Oberkante
@@ -623,7 +619,6 @@ Public Class bordKasslerSonderbord : Inherits SATemplate
         longParams.Add("ueberhoehungsneigungVerwenden", ueberhoehungsneigungVerwendenDefault)
 
         'Parameter mit Shape und Korridorcode
-        stringParams = corridorState.ParamsString
 
         For index = 0 To 11
             If index = 1 Then

@@ -102,7 +102,7 @@ Public Class KombinationBordFaseBetonmulde
     Try
       side = paramsL.Value("Side")
     Catch
-      side = 0 '0...rechts 1...links
+      side = seiteDefault '0...rechts 1...links
     End Try
 
     Dim faktor As SByte = 1
@@ -184,7 +184,7 @@ Public Class KombinationBordFaseBetonmulde
     Try
       ueberhoehungsneigungVerwenden = paramsL.Value("ueberhoehungsneigungVerwenden")
     Catch
-      ueberhoehungsneigungVerwenden = 0
+      ueberhoehungsneigungVerwenden = ueberhoehungsneigungVerwendenDefault
     End Try
 
     ' From here on the base slope is the value GetSlope returns, not the raw parameter.
@@ -278,7 +278,7 @@ Public Class KombinationBordFaseBetonmulde
     If versatzRueckenstuetze >= bordhoehe Then versatzRueckenstuetze = bordhoehe - 0.001
 
     'default for abtreppungRueckenstuetze
-    If abtreppungRueckenstuetze = 0 Then abtreppungRueckenstuetze = 0.03
+    If abtreppungRueckenstuetze = 0 Then abtreppungRueckenstuetze = abtreppungRueckenstuetzeDefault
     If abtreppungRueckenstuetze < 0 Then abtreppungRueckenstuetze = -abtreppungRueckenstuetze
     If abtreppungRueckenstuetze >= bordhoehe - versatzRueckenstuetze Then abtreppungRueckenstuetze = bordhoehe - versatzRueckenstuetze - 0.001
 

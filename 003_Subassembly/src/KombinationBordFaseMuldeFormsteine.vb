@@ -236,7 +236,7 @@ Public Class KombinationBordFaseMuldeFormsteine
         ' defaults registered in GetInputParametersImplement and must stay in step with them.
         Dim codestyles(12) As String
         Dim points(12) As String
-        Dim i As Byte = 0
+        Dim i As Byte
         For i = 0 To 12
             Try
                 codestyles(i) = stringParams.Value("l" & (i + 1).ToString())
@@ -381,7 +381,7 @@ Public Class KombinationBordFaseMuldeFormsteine
         End If
 
         If eingangsparameter_abtreppungRueckenstuetze = 0 Then
-            eingangsparameter_abtreppungRueckenstuetze = 0.03
+            eingangsparameter_abtreppungRueckenstuetze = abtreppungRueckenstuetzeDefault
         End If
         If eingangsparameter_abtreppungRueckenstuetze < 0 Then
             eingangsparameter_abtreppungRueckenstuetze = -eingangsparameter_abtreppungRueckenstuetze
@@ -395,13 +395,13 @@ Public Class KombinationBordFaseMuldeFormsteine
 
         ' Get the point and link collections from the state object for convenience.
         Dim pts As PointCollection = corridorState.Points
-        Dim pWi, pWoe, pZae As Double
+        Dim pWi, pHoe, pHoeUnten As Double
 
 
         pWi = 0
-        pWoe = 0
-        ' pZae is the common bottom line of every stone, -0.12 with defaults.
-        pZae = -eingangsparameter_steinhoeheAussen
+        pHoe = 0
+        ' pHoeUnten is the common bottom line of every stone, -0.12 with defaults.
+        pHoeUnten = -eingangsparameter_steinhoeheAussen
 
         ' ----------------------------------------------------------------------
         ' punkte erzeugen
@@ -410,8 +410,8 @@ Public Class KombinationBordFaseMuldeFormsteine
 
 
         ' bordkante
-        aPkt(0) = pts.Add(pWi, pWoe, "")
-        aPkt(1) = pts.Add(pWi, pZae, "")
+        aPkt(0) = pts.Add(pWi, pHoe, "")
+        aPkt(1) = pts.Add(pWi, pHoeUnten, "")
         For i = 0 To 1
             ' Point code slots: p1 chamfer top, p2 chamfer foot, p3 curb bottom below the chamfer
             ' foot, p4 curb foot at the back, p5 curb top back corner, p6 middle top, p7 offset 0
@@ -426,50 +426,50 @@ Public Class KombinationBordFaseMuldeFormsteine
         pWi = seitenvorfaktor * eingangsparameter_steinbreiteAussen
         ' With defaults the stone tops lie at -0.12 + 0.1 = -0.02. Only offset 0 and the middle
         ' edge reach height 0.
-        pWoe = -eingangsparameter_steinhoeheAussen + eingangsparameter_steinhoeheMittig
-        aPkt(2) = pts.Add(pWi, pWoe, "")
-        aPkt(3) = pts.Add(pWi, pZae, "")
+        pHoe = -eingangsparameter_steinhoeheAussen + eingangsparameter_steinhoeheMittig
+        aPkt(2) = pts.Add(pWi, pHoe, "")
+        aPkt(3) = pts.Add(pWi, pHoeUnten, "")
 
 
         'viereckige pflastersteine
         For k As Long = 1 To eingangsparameter_anzahlPflastersteine - 2
             pWi = pWi + seitenvorfaktor * eingangsparameter_steinbreiteInnen
-            aPkt(2 * k + 2) = pts.Add(pWi, pWoe, "")
-            aPkt(2 * k + 3) = pts.Add(pWi, pZae, "")
+            aPkt(2 * k + 2) = pts.Add(pWi, pHoe, "")
+            aPkt(2 * k + 3) = pts.Add(pWi, pHoeUnten, "")
         Next
 
         ' mittlerer unterster pflasterstein
         ' ---------------------------------
         pWi = pWi + seitenvorfaktor * eingangsparameter_steinbreiteAussen
-        pWoe = 0
-        aPkt(2 * eingangsparameter_anzahlPflastersteine) = pts.Add(pWi, pWoe, "")
+        pHoe = 0
+        aPkt(2 * eingangsparameter_anzahlPflastersteine) = pts.Add(pWi, pHoe, "")
         Utilities.AddCodeToPoint(pts, aPkt(2 * eingangsparameter_anzahlPflastersteine).Index, points(5))
-        aPkt(2 * eingangsparameter_anzahlPflastersteine + 1) = pts.Add(pWi, pZae, "")
+        aPkt(2 * eingangsparameter_anzahlPflastersteine + 1) = pts.Add(pWi, pHoeUnten, "")
         Utilities.AddCodeToPoint(pts, aPkt(2 * eingangsparameter_anzahlPflastersteine + 1).Index, points(8))
 
 
         ' mittlerer oberster pflasterstein
         ' --------------------------------
-        pWoe = eingangsparameter_auftrittshoehe - eingangsparameter_hoeheDerFase
-        aPkt(2 * eingangsparameter_anzahlPflastersteine + 2) = pts.Add(pWi, pWoe, "")
+        pHoe = eingangsparameter_auftrittshoehe - eingangsparameter_hoeheDerFase
+        aPkt(2 * eingangsparameter_anzahlPflastersteine + 2) = pts.Add(pWi, pHoe, "")
         ' Offsets are taken from the already mirrored point 2N, so adding seitenvorfaktor times a
         ' width continues in the drawing direction. With defaults and 3 stones, the middle edge is
         ' at 0.3, the chamfer top at 0.33 and the curb back at 0.45.
         pWi = aPkt(2 * eingangsparameter_anzahlPflastersteine).Offset + seitenvorfaktor * eingangsparameter_breiteFase
-        pWoe = eingangsparameter_auftrittshoehe
-        aPkt(2 * eingangsparameter_anzahlPflastersteine + 3) = pts.Add(pWi, pWoe, "")
+        pHoe = eingangsparameter_auftrittshoehe
+        aPkt(2 * eingangsparameter_anzahlPflastersteine + 3) = pts.Add(pWi, pHoe, "")
         For i = 0 To 1
             Utilities.AddCodeToPoint(pts, aPkt(2 * eingangsparameter_anzahlPflastersteine + 2 + i).Index, points(1 - i))
         Next i
 
         pWi = aPkt(2 * eingangsparameter_anzahlPflastersteine).Offset + seitenvorfaktor * eingangsparameter_bordbreite
-        aPkt(2 * eingangsparameter_anzahlPflastersteine + 4) = pts.Add(pWi, pWoe, "")
-        pWoe = pWoe - eingangsparameter_bordhoehe
-        aPkt(2 * eingangsparameter_anzahlPflastersteine + 5) = pts.Add(pWi, pWoe, "")
+        aPkt(2 * eingangsparameter_anzahlPflastersteine + 4) = pts.Add(pWi, pHoe, "")
+        pHoe = pHoe - eingangsparameter_bordhoehe
+        aPkt(2 * eingangsparameter_anzahlPflastersteine + 5) = pts.Add(pWi, pHoe, "")
 
         'einschnitt rückenstütze
         pWi = aPkt(2 * eingangsparameter_anzahlPflastersteine + 2).Offset
-        aPkt(2 * eingangsparameter_anzahlPflastersteine + 6) = pts.Add(pWi, pWoe, "")
+        aPkt(2 * eingangsparameter_anzahlPflastersteine + 6) = pts.Add(pWi, pHoe, "")
         For i = 0 To 2
             Utilities.AddCodeToPoint(pts, aPkt(2 * eingangsparameter_anzahlPflastersteine + 4 + i).Index, points(4 - i))
         Next i
@@ -477,24 +477,24 @@ Public Class KombinationBordFaseMuldeFormsteine
         ' rueckenstuetze außenkante
         ' --------------------------------
         pWi = 0
-        pWoe = pWoe - eingangsparameter_dickeUnterbeton
-        aPkt(2 * eingangsparameter_anzahlPflastersteine + 7) = pts.Add(pWi, pWoe, "")
+        pHoe = pHoe - eingangsparameter_dickeUnterbeton
+        aPkt(2 * eingangsparameter_anzahlPflastersteine + 7) = pts.Add(pWi, pHoe, "")
 
         pWi = aPkt(2 * eingangsparameter_anzahlPflastersteine + 4).Offset + seitenvorfaktor * eingangsparameter_breiteRueckenstuetze
         ' The bed bottom slopes away from the point at offset 0, using the absolute offset. A
         ' negative slope therefore lowers it moving outward on either side. With defaults and 3
         ' stones the offset is 0.55 and the height -0.38 + (-0.025 * 0.55) = -0.39375.
-        pWoe = pWoe + eingangsparameter_vorgabequerneigung * Math.Abs(pWi)
-        aPkt(2 * eingangsparameter_anzahlPflastersteine + 8) = pts.Add(pWi, pWoe, "")
+        pHoe = pHoe + eingangsparameter_vorgabequerneigung * Math.Abs(pWi)
+        aPkt(2 * eingangsparameter_anzahlPflastersteine + 8) = pts.Add(pWi, pHoe, "")
 
         ' With defaults the step lies at -0.02, and the upper back-support corner below it at 0.12
         ' - 0.11 = 0.01.
-        pWoe = eingangsparameter_auftrittshoehe - eingangsparameter_versatzRueckenstuetze - eingangsparameter_abtreppungRueckenstuetze
-        aPkt(2 * eingangsparameter_anzahlPflastersteine + 9) = pts.Add(pWi, pWoe, "")
+        pHoe = eingangsparameter_auftrittshoehe - eingangsparameter_versatzRueckenstuetze - eingangsparameter_abtreppungRueckenstuetze
+        aPkt(2 * eingangsparameter_anzahlPflastersteine + 9) = pts.Add(pWi, pHoe, "")
 
         pWi = aPkt(2 * eingangsparameter_anzahlPflastersteine + 4).Offset
-        pWoe = eingangsparameter_auftrittshoehe - eingangsparameter_versatzRueckenstuetze
-        aPkt(2 * eingangsparameter_anzahlPflastersteine + 10) = pts.Add(pWi, pWoe, "")
+        pHoe = eingangsparameter_auftrittshoehe - eingangsparameter_versatzRueckenstuetze
+        aPkt(2 * eingangsparameter_anzahlPflastersteine + 10) = pts.Add(pWi, pHoe, "")
 
         For i = 0 To 3
             Utilities.AddCodeToPoint(pts, aPkt(2 * eingangsparameter_anzahlPflastersteine + 7 + i).Index, points(9 + i))

@@ -209,19 +209,19 @@ Public Class KombinationBordFaseMuldeRechteckpflaster
         vorgabequerneigung = Utilities.GetSlope(Side, ueberhoehungsneigungVerwenden, corridorState, vorgabequerneigung)
 
         'array for the pointcodes of edge and shape codes
-        Dim points(9) As String
+        Dim linkcodes(9) As String
         Dim pointgroups(10) As String
         For k As Byte = 0 To 9
             Try
-                points(k) = ParamsString.Value("l" & (k + 1).ToString)
+                linkcodes(k) = ParamsString.Value("l" & (k + 1).ToString)
             Catch
                 Select Case k
                     Case 1
-                        points(k) = "OK_Bordstein,Planung"
+                        linkcodes(k) = "OK_Bordstein,Planung"
                     Case 5
-                        points(k) = "OK_Pflastermulde,Planung"
+                        linkcodes(k) = "OK_Pflastermulde,Planung"
                     Case Else
-                        points(k) = "NONE"
+                        linkcodes(k) = "NONE"
                 End Select
             End Try
         Next k
@@ -258,8 +258,6 @@ Public Class KombinationBordFaseMuldeRechteckpflaster
         If muldentiefe < 0.0 Then muldentiefe = -muldentiefe
         If pflastersteinbreite = 0.0 Then pflastersteinbreite = pflastersteinbreiteDefault
         If pflastersteinbreite < 0.0 Then pflastersteinbreite = -pflastersteinbreite
-        If dickeUnterbeton = 0.0 Then dickeUnterbeton = dickeUnterbetonDefault
-        If dickeUnterbeton < 0.0 Then dickeUnterbeton = -dickeUnterbeton
         If dickeUnterbeton = 0.0 Then dickeUnterbeton = dickeUnterbetonDefault
         If dickeUnterbeton < 0.0 Then dickeUnterbeton = -dickeUnterbeton
         If breiteRueckenstuetze = 0.0 Then breiteRueckenstuetze = breiteRueckenstuetzeDefault
@@ -303,11 +301,11 @@ Public Class KombinationBordFaseMuldeRechteckpflaster
 
             Case Else 'Mulde ist ein Kreisbogen
                 ' Upper end of the bracket: the arc chord cannot exceed the summed stone widths.
-                Dim pflastermuldentiefe2 As Double = anzahlPflastersteine * pflastersteinbreite
-                Dim ry As Double = 0
+                Dim rcMax As Double = anzahlPflastersteine * pflastersteinbreite
+                Dim rcMin As Double = 0
                 'find rc
                 Dim i2 As Byte
-                ' Each pass halves the bracket between ry and pflastermuldentiefe2, which starts
+                ' Each pass halves the bracket between rcMin and rcMax, which starts
                 ' as 0 to anzahlPflastersteine·pflastersteinbreite. After 20 passes it is that
                 ' width over 2^20, e.g. 0.5 / 1048576 ≈ 0.00000048 with the defaults.
                 For i2 = 1 To 20
@@ -319,11 +317,11 @@ Public Class KombinationBordFaseMuldeRechteckpflaster
                     ' width w spans more than its arc segment, so rc is raised; otherwise rc is
                     ' lowered.
                     If -rc ^ 2 / (4 * muldentiefe) - muldentiefe + pflastersteinbreite / Math.Sin(2 / anzahlPflastersteine * Math.Atan(2 * muldentiefe / rc)) > 0 Then
-                        ry = rc
-                        rc = (pflastermuldentiefe2 + rc) / 2
+                        rcMin = rc
+                        rc = (rcMax + rc) / 2
                     Else
-                        pflastermuldentiefe2 = rc
-                        rc = (ry + rc) / 2
+                        rcMax = rc
+                        rc = (rcMin + rc) / 2
                     End If
                 Next i2
                 ' yc is R − muldentiefe, the height of the arc centre above the chord. E.g. rc =
@@ -401,7 +399,7 @@ Public Class KombinationBordFaseMuldeRechteckpflaster
         x = ptvla(anzahlPflastersteine + 1).Offset + Direction * breiteFase
         h = auftrittshoehe
         ptvla(3 * anzahlPflastersteine + 2) = pts.Add(x, h, "")
-        Dim q As Byte = 0
+        Dim q As Byte
         ' 3n+1 gets p2 and 3n+2 gets p1; the gutter points carry no point code.
         For q = 1 To 2
             Utilities.AddCodeToPoint(pts, ptvla(3 * anzahlPflastersteine + q).Index, pointgroups(2 - q))
@@ -462,7 +460,7 @@ Public Class KombinationBordFaseMuldeRechteckpflaster
             ptLa(0) = ptvla(j - 1)
             ptLa(1) = ptvla(j)
             lnkLa(j - 1) = lnks.Add(ptLa, "")
-            Utilities.AddCodeToLink(lnks, lnkLa(j - 1).Index, points(5))
+            Utilities.AddCodeToLink(lnks, lnkLa(j - 1).Index, linkcodes(5))
 
             ptLa(0) = ptvla(j)
             ptLa(1) = ptvla(2 * j + anzahlPflastersteine)
@@ -489,7 +487,7 @@ Public Class KombinationBordFaseMuldeRechteckpflaster
         lnkLa(4 * anzahlPflastersteine + 2) = lnks.Add(ptLa, "")
         ' 3n+5→3n+1 gets l3, 3n+1→3n+2 gets l2, and 3n+2→3n+3 gets l1.
         For q = 0 To 2
-            Utilities.AddCodeToLink(lnks, lnkLa(4 * anzahlPflastersteine + q).Index, points(2 - q))
+            Utilities.AddCodeToLink(lnks, lnkLa(4 * anzahlPflastersteine + q).Index, linkcodes(2 - q))
         Next q
 
         ptLa(0) = ptvla(3 * anzahlPflastersteine + 3)
@@ -499,7 +497,7 @@ Public Class KombinationBordFaseMuldeRechteckpflaster
         ptLa(1) = ptvla(3 * anzahlPflastersteine + 5)
         lnkLa(4 * anzahlPflastersteine + 4) = lnks.Add(ptLa, "")
         For q = 0 To 1
-            Utilities.AddCodeToLink(lnks, lnkLa(4 * anzahlPflastersteine + 3 + q).Index, points(4 - q))
+            Utilities.AddCodeToLink(lnks, lnkLa(4 * anzahlPflastersteine + 3 + q).Index, linkcodes(4 - q))
         Next q
 
         ptLa(0) = ptvla(3 * anzahlPflastersteine + 5)
@@ -508,7 +506,7 @@ Public Class KombinationBordFaseMuldeRechteckpflaster
         ptLa(0) = ptvla(3 * anzahlPflastersteine + 6)
         ptLa(1) = ptvla(0)
         lnkLa(4 * anzahlPflastersteine + 6) = lnks.Add(ptLa, "")
-        Utilities.AddCodeToLink(lnks, lnkLa(4 * anzahlPflastersteine + 6).Index, points(5))
+        Utilities.AddCodeToLink(lnks, lnkLa(4 * anzahlPflastersteine + 6).Index, linkcodes(5))
 
         'Unterbeton und Rückenstütze:
         ptLa(0) = ptvla(anzahlPflastersteine)
@@ -522,7 +520,7 @@ Public Class KombinationBordFaseMuldeRechteckpflaster
         ' Links 4n+7 to 4n+11 get l6 to l10, so the first base link shares l6 with the stone tops;
         ' 4n+12 gets none.
         For q = 0 To 4
-            Utilities.AddCodeToLink(lnks, lnkLa(4 * anzahlPflastersteine + 7 + q).Index, points(5 + q))
+            Utilities.AddCodeToLink(lnks, lnkLa(4 * anzahlPflastersteine + 7 + q).Index, linkcodes(5 + q))
         Next q
 
         ptLa(0) = ptvla(3 * anzahlPflastersteine + 11)

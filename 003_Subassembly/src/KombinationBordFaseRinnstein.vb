@@ -86,7 +86,7 @@ Public Class KombinationBordFaseRinnstein
         Dim anzahlRinnsteine As Long
         'Variables for RS-subassemblie
         Dim rinnsteinbreite, rinnsteinhoehe, querneigungRinnstein As Double
-        Dim rsUeberhoehung As Object
+        Dim rsUeberhoehungsneigungVerwenden As Object
         Dim rechteckBeginReferenzlinie As Double
         'Variables for US
         Dim dickeUnterbeton As Double
@@ -95,7 +95,7 @@ Public Class KombinationBordFaseRinnstein
         Dim versatzRueckenstuetze, abtreppungRueckenstuetze As Double
         'Vorgabequerneigung
         Dim vorgabequerneigung As Double
-        Dim Ueberhoehung As Long
+        Dim ueberhoehungsneigungVerwenden As Long
 
         'ParamsLong / ParamsDouble===========================================================
         Try : seite = oParamsLong.Value("Side") : Catch : seite = seiteDefault : End Try
@@ -118,19 +118,19 @@ Public Class KombinationBordFaseRinnstein
         Try : rinnsteinhoehe = oParamsDouble.Value("rinnsteinHoehe") : Catch : rinnsteinhoehe = rinnsteinhoeheDefault : End Try
         Try : rinnsteinbreite = oParamsDouble.Value("rinnsteinBreite") : Catch : rinnsteinbreite = rinnsteinbreiteDefault : End Try
         Try : querneigungRinnstein = oParamsDouble.Value("querneigungRinnstein") : Catch : querneigungRinnstein = querneigungRinnsteinDefault : End Try
-        Try : rsUeberhoehung = oParamsLong.Value("rsUeberhoehungsneigungVerwenden") : Catch : rsUeberhoehung = 0 : End Try
+        Try : rsUeberhoehungsneigungVerwenden = oParamsLong.Value("rsUeberhoehungsneigungVerwenden") : Catch : rsUeberhoehungsneigungVerwenden = rsUeberhoehungsneigungVerwendenDefault : End Try
         ' All geometry below uses the slope returned here, not the entered value.
-        querneigungRinnstein = Utilities.GetSlope(seite, CLng(rsUeberhoehung), corridorState, querneigungRinnstein)
+        querneigungRinnstein = Utilities.GetSlope(seite, CLng(rsUeberhoehungsneigungVerwenden), corridorState, querneigungRinnstein)
 
         Try : dickeUnterbeton = oParamsDouble.Value("dickeUnterbeton") : Catch : dickeUnterbeton = dickeUnterbetonDefault : End Try
 
-        Try : breiteRueckenstuetze = oParamsDouble.Value("breiteRueckenstuetze") : Catch : breiteRueckenstuetze = 0.1 : End Try
+        Try : breiteRueckenstuetze = oParamsDouble.Value("breiteRueckenstuetze") : Catch : breiteRueckenstuetze = breiteRueckenstuetzeDefault : End Try
         Try : versatzRueckenstuetze = oParamsDouble.Value("versatzRueckenstuetze") : Catch : versatzRueckenstuetze = versatzRueckenstuetzeDefault : End Try
-        Try : abtreppungRueckenstuetze = oParamsDouble.Value("abtreppungRueckenstuetze") : Catch : abtreppungRueckenstuetze = 0.03 : End Try
+        Try : abtreppungRueckenstuetze = oParamsDouble.Value("abtreppungRueckenstuetze") : Catch : abtreppungRueckenstuetze = abtreppungRueckenstuetzeDefault : End Try
 
         Try : vorgabequerneigung = oParamsDouble.Value("vorgabequerneigung") : Catch : vorgabequerneigung = vorgabequerneigungDefault : End Try
-        Try : Ueberhoehung = oParamsLong.Value("ueberhoehungsneigungVerwenden") : Catch : Ueberhoehung = 0 : End Try
-        vorgabequerneigung = Utilities.GetSlope(seite, Ueberhoehung, corridorState, vorgabequerneigung)
+        Try : ueberhoehungsneigungVerwenden = oParamsLong.Value("ueberhoehungsneigungVerwenden") : Catch : ueberhoehungsneigungVerwenden = ueberhoehungsneigungVerwendenDefault : End Try
+        vorgabequerneigung = Utilities.GetSlope(seite, ueberhoehungsneigungVerwenden, corridorState, vorgabequerneigung)
 
         'ParamsString========================================================================
         Dim links(12), pnts(12) As String
@@ -172,7 +172,7 @@ Public Class KombinationBordFaseRinnstein
 
         ' n sizes the point and link arrays. A zero count falls back to 3.
         If anzahlRinnsteine < 0 Then : anzahlRinnsteine = -anzahlRinnsteine : End If
-        If anzahlRinnsteine = 0 Then : anzahlRinnsteine = 3 : End If
+        If anzahlRinnsteine = 0 Then : anzahlRinnsteine = anzahlRinnsteineDefault : End If
         If dickeUnterbeton = 0 Then : dickeUnterbeton = dickeUnterbetonDefault : End If
         If dickeUnterbeton < 0 Then : dickeUnterbeton = -dickeUnterbeton : End If
         If rinnsteinhoehe = 0 Then : rinnsteinhoehe = rinnsteinhoeheDefault : End If

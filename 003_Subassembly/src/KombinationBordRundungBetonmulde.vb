@@ -88,10 +88,10 @@ Public Class KombinationBordRundungBetonmulde
         Try
             side = paramsLong.Value("Side")
         Catch
-            side = 0
+            side = seiteDefault
         End Try
         Dim sideFactor As Integer = 1
-        Dim bordhoehe, verkehrshoehe, auftrittshoehe,
+        Dim bordhoehe, auftrittshoehe,
             bordbreite, muldenhoehe, muldentiefe, muldenbreite,
             seitenbreite, dickeUnterbeton, breiteRueckenstuetze,
             versatzRueckenstuetze, abtreppungRueckenstuetze,
@@ -112,68 +112,68 @@ Public Class KombinationBordRundungBetonmulde
         Try
             radius = paramsDouble.Value("radius")
         Catch
-            radius = 0.03
+            radius = radiusDefault
         End Try
         Try
-            verkehrshoehe = paramsDouble.Value("auftrittshoehe")
+            auftrittshoehe = paramsDouble.Value("auftrittshoehe")
         Catch
-            verkehrshoehe = 0.03
+            auftrittshoehe = auftrittshoeheDefault
         End Try
         Try
             bordbreite = paramsDouble.Value("bordbreite")
         Catch
-            bordbreite = 0.15
+            bordbreite = bordbreiteDefault
         End Try
         Try
             muldenhoehe = paramsDouble.Value("muldenhoehe")
         Catch
-            muldenhoehe = 0.15
+            muldenhoehe = muldenhoeheDefault
         End Try
         Try
             muldentiefe = paramsDouble.Value("muldentiefe")
         Catch
-            muldentiefe = 0.03
+            muldentiefe = muldentiefeDefault
         End Try
         Try
             muldenbreite = paramsDouble.Value("muldenbreite")
         Catch
-            muldenbreite = 0.4
+            muldenbreite = muldenbreiteDefault
         End Try
         Try
             seitenbreite = paramsDouble.Value("seitenbreite")
         Catch
-            seitenbreite = 0.03
+            seitenbreite = seitenbreiteDefault
         End Try
         Try
             dickeUnterbeton = paramsDouble.Value("dickeUnterbeton")
         Catch
-            dickeUnterbeton = 0.2
+            dickeUnterbeton = dickeUnterbetonDefault
         End Try
         Try
             breiteRueckenstuetze = paramsDouble.Value("breiteRueckenstuetze")
         Catch
-            breiteRueckenstuetze = 0.1
+            breiteRueckenstuetze = breiteRueckenstuetzeDefault
         End Try
         Try
             versatzRueckenstuetze = paramsDouble.Value("versatzRueckenstuetze")
         Catch
-            versatzRueckenstuetze = 0.11
+            versatzRueckenstuetze = versatzRueckenstuetzeDefault
         End Try
         Try
             abtreppungRueckenstuetze = paramsDouble.Value("abtreppungRueckenstuetze")
         Catch
-            abtreppungRueckenstuetze = 0.03
+            abtreppungRueckenstuetze = abtreppungRueckenstuetzeDefault
         End Try
         Try
             querneigung = paramsDouble.Value("vorgabequerneigung")
         Catch
-            querneigung = -0.025
+            querneigung = vorgabequerneigungDefault
         End Try
         Dim ueberhoehungsneigungVerwenden As Long
         Try
             ueberhoehungsneigungVerwenden = paramsLong.Value("ueberhoehungsneigungVerwenden")
         Catch
-            ueberhoehungsneigungVerwenden = 0
+            ueberhoehungsneigungVerwenden = ueberhoehungsneigungVerwendenDefault
         End Try
         ' The crossfall used for the base concrete is whatever GetSlope returns; the parameter
         ' value is only passed in to it.
@@ -216,7 +216,7 @@ Public Class KombinationBordRundungBetonmulde
             bordbreite = -bordbreite
         End If
         If radius = 0 Then
-            radius = 0.03
+            radius = radiusDefault
         End If
         If radius < 0 Then
             radius = -radius
@@ -230,16 +230,16 @@ Public Class KombinationBordRundungBetonmulde
             radius = bordhoehe - 0.001
         End If
 
-        If verkehrshoehe = 0 Then
-            verkehrshoehe = 0.03
+        If auftrittshoehe = 0 Then
+            auftrittshoehe = auftrittshoeheDefault
         End If
-        If verkehrshoehe < 0 Then
-            verkehrshoehe = -verkehrshoehe
+        If auftrittshoehe < 0 Then
+            auftrittshoehe = -auftrittshoehe
         End If
-        ' This keeps the curb bottom, at verkehrshoehe - bordhoehe, at or below the gutter top at
+        ' This keeps the curb bottom, at auftrittshoehe - bordhoehe, at or below the gutter top at
         ' elevation 0.
-        If verkehrshoehe > bordhoehe Then
-            verkehrshoehe = bordhoehe
+        If auftrittshoehe > bordhoehe Then
+            auftrittshoehe = bordhoehe
         End If
 
         If dickeUnterbeton = 0 Then
@@ -249,15 +249,15 @@ Public Class KombinationBordRundungBetonmulde
             dickeUnterbeton = -dickeUnterbeton
         End If
         If muldenhoehe = 0 Then
-            muldenhoehe = 0.15
+            muldenhoehe = muldenhoeheDefault
         End If
         If muldenhoehe < 0 Then
             muldenhoehe = -muldenhoehe
         End If
-        ' This keeps the gutter bottom above the base concrete underside at verkehrshoehe -
+        ' This keeps the gutter bottom above the base concrete underside at auftrittshoehe -
         ' bordhoehe - dickeUnterbeton. With the defaults the limit is 0.3 + 0.2 - 0.03 = 0.47.
-        If muldenhoehe >= bordhoehe + dickeUnterbeton - verkehrshoehe Then
-            muldenhoehe = bordhoehe + dickeUnterbeton - verkehrshoehe - 0.001
+        If muldenhoehe >= bordhoehe + dickeUnterbeton - auftrittshoehe Then
+            muldenhoehe = bordhoehe + dickeUnterbeton - auftrittshoehe - 0.001
         End If
         ' Zero is kept here and selects a flat gutter. The depth stays below muldenhoehe so the
         ' dip cannot reach the gutter bottom.
@@ -278,7 +278,7 @@ Public Class KombinationBordRundungBetonmulde
             muldenbreite = muldenhoehe
         End If
         If seitenbreite = 0 Then
-            seitenbreite = 0.03
+            seitenbreite = seitenbreiteDefault
         End If
         If seitenbreite < 0 Then
             seitenbreite = -seitenbreite
@@ -306,7 +306,7 @@ Public Class KombinationBordRundungBetonmulde
             versatzRueckenstuetze = bordhoehe - 0.001
         End If
         If abtreppungRueckenstuetze = 0 Then
-            abtreppungRueckenstuetze = 0.03
+            abtreppungRueckenstuetze = abtreppungRueckenstuetzeDefault
         End If
         If abtreppungRueckenstuetze < 0 Then
             abtreppungRueckenstuetze = -abtreppungRueckenstuetze
@@ -391,23 +391,23 @@ Public Class KombinationBordRundungBetonmulde
         points(11) = corridorPoints.Add(posX, posY)
         Utilities.AddCodeToPoint(corridorPoints, points(11).Index, pointCodes(5))
         posX = sideFactor * (muldenbreite + radius)
-        posY = verkehrshoehe
+        posY = auftrittshoehe
         points(12) = corridorPoints.Add(posX, posY)
         Utilities.AddCodeToPoint(corridorPoints, points(12).Index, pointCodes(0))
         ' Radius des Bordes
         For i As Byte = 6 To 9 Step 1
             posX = sideFactor * (muldenbreite + radius + System.Math.Cos(i * Math.PI / 10) * radius)
-            posY = verkehrshoehe - radius + System.Math.Sin(i * Math.PI / 10) * radius
+            posY = auftrittshoehe - radius + System.Math.Sin(i * Math.PI / 10) * radius
             points(i + 7) = corridorPoints.Add(posX, posY)
         Next
         posX = sideFactor * muldenbreite
-        posY = verkehrshoehe - radius
+        posY = auftrittshoehe - radius
         points(17) = corridorPoints.Add(posX, posY)
-        posY = verkehrshoehe - bordhoehe
+        posY = auftrittshoehe - bordhoehe
         points(18) = corridorPoints.Add(posX, posY)
         posX = sideFactor * (muldenbreite + bordbreite)
         points(19) = corridorPoints.Add(posX, posY)
-        posY = verkehrshoehe
+        posY = auftrittshoehe
         points(20) = corridorPoints.Add(posX, posY)
 
         ' Points 17..20 take p2..p5.
@@ -423,11 +423,11 @@ Public Class KombinationBordRundungBetonmulde
         ' gives a fall of 0.01625.
         posY = posY + querneigung * (muldenbreite + bordbreite + breiteRueckenstuetze)
         points(22) = corridorPoints.Add(posX, posY)
-        posY = verkehrshoehe - versatzRueckenstuetze - abtreppungRueckenstuetze
+        posY = auftrittshoehe - versatzRueckenstuetze - abtreppungRueckenstuetze
         points(23) = corridorPoints.Add(posX, posY)
         ' Point 24 lies on the curb back face, at the offset of point 19.
         posX = points(19).Offset
-        posY = verkehrshoehe - versatzRueckenstuetze
+        posY = auftrittshoehe - versatzRueckenstuetze
         points(24) = corridorPoints.Add(posX, posY)
 
         ' Points 21..24 take p10..p13.
@@ -437,9 +437,9 @@ Public Class KombinationBordRundungBetonmulde
 
         Dim pointsToDrawLink(1) As Autodesk.Civil.DatabaseServices.Point
         Dim links(26) As Autodesk.Civil.DatabaseServices.Link
-        Dim linkCodeArray1(11) As Autodesk.Civil.DatabaseServices.Link
-        Dim linkCodeArray2(8) As Autodesk.Civil.DatabaseServices.Link
-        Dim linkCodeArray3(7) As Autodesk.Civil.DatabaseServices.Link
+        Dim muldeShapeLinks(11) As Autodesk.Civil.DatabaseServices.Link
+        Dim bordsteinShapeLinks(8) As Autodesk.Civil.DatabaseServices.Link
+        Dim unterbetonShapeLinks(7) As Autodesk.Civil.DatabaseServices.Link
 
         ' Zeichne Link von Punkt 11 nach 0.
         pointsToDrawLink(0) = points(11)
@@ -509,22 +509,22 @@ Public Class KombinationBordRundungBetonmulde
         ' Shapes zeichnen.
         ' Rinne
         For i As Byte = 0 To 11 Step 1
-            linkCodeArray1(i) = links(i)
+            muldeShapeLinks(i) = links(i)
         Next
-        corridorShapes.Add(linkCodeArray1, paramsString.Value("s3"))
+        corridorShapes.Add(muldeShapeLinks, paramsString.Value("s3"))
         ' Bordstein.
         For i As Byte = 0 To 8 Step 1
-            linkCodeArray2(i) = links(i + 12)
+            bordsteinShapeLinks(i) = links(i + 12)
         Next
-        corridorShapes.Add(linkCodeArray2, paramsString.Value("s1"))
+        corridorShapes.Add(bordsteinShapeLinks, paramsString.Value("s1"))
         ' Oberbeton.
-        linkCodeArray3(0) = links(19)
+        unterbetonShapeLinks(0) = links(19)
         For i As Byte = 1 To 5 Step 1
-            linkCodeArray3(i) = links(i + 20)
+            unterbetonShapeLinks(i) = links(i + 20)
         Next
-        linkCodeArray3(6) = links(10)
-        linkCodeArray3(7) = links(26)
-        corridorShapes.Add(linkCodeArray3, paramsString.Value("s2"))
+        unterbetonShapeLinks(6) = links(10)
+        unterbetonShapeLinks(7) = links(26)
+        corridorShapes.Add(unterbetonShapeLinks, paramsString.Value("s2"))
 
         '' End of user code.
 

@@ -275,14 +275,14 @@ Public Class KombinationBordRundungMuldeFormsteine
             If bordhoehe < 0 Then bordhoehe = -bordhoehe
             If bordbreite = 0 Then bordbreite = bordbreiteDefault
             If bordbreite < 0 Then bordbreite = -bordbreite
-            If radius = 0 Then radius = 0.03
+            If radius = 0 Then radius = radiusDefault
             If radius < 0 Then radius = -radius
             ' Keeps the arc inside the curb by holding radius below both bordbreite and
             ' bordhoehe. For example, bordbreite 0.02 with radius 0.03 gives radius 0.019.
             ' These checks rely on bordbreite and bordhoehe being normalized first.
             If radius >= bordbreite Then radius = bordbreite - 0.001
             If radius >= bordhoehe Then radius = bordhoehe - 0.001
-            If auftrittshoehe = 0 Then auftrittshoehe = 0.03
+            If auftrittshoehe = 0 Then auftrittshoehe = auftrittshoeheDefault
             If auftrittshoehe < 0 Then auftrittshoehe = -auftrittshoehe
             ' An auftrittshoehe above bordhoehe would put the curb bottom above level 0.
             If auftrittshoehe > bordhoehe Then auftrittshoehe = bordhoehe
@@ -290,27 +290,27 @@ Public Class KombinationBordRundungMuldeFormsteine
             ' The layout assumes two outer stones of steinbreiteAussen and n - 2 inner ones of
             ' steinbreiteInnen. Defaults give a gutter 0.1 + 0.1 + 0.1 = 0.30 wide.
             If anzahlPflastersteine < 3 Then anzahlPflastersteine = 3
-            If steinhoeheMittig = 0 Then steinhoeheMittig = 0.1
+            If steinhoeheMittig = 0 Then steinhoeheMittig = steinhoeheMittigDefault
             If steinhoeheMittig < 0 Then steinhoeheMittig = -steinhoeheMittig
             If steinhoeheAussen = 0 Then steinhoeheAussen = steinhoeheAussenDefault
             If steinhoeheAussen < 0 Then steinhoeheAussen = -steinhoeheAussen
             ' Keeps the inner joint tops at or below 0, so the gutter never rises above its
             ' edges.
             If steinhoeheAussen < steinhoeheMittig Then steinhoeheAussen = steinhoeheMittig
-            If steinbreiteAussen = 0 Then steinbreiteAussen = 0.1
+            If steinbreiteAussen = 0 Then steinbreiteAussen = steinbreiteAussenDefault
             If steinbreiteAussen < 0 Then steinbreiteAussen = -steinbreiteAussen
-            If steinbreiteInnen = 0 Then steinbreiteInnen = 0.1
+            If steinbreiteInnen = 0 Then steinbreiteInnen = steinbreiteInnenDefault
             If steinbreiteInnen < 0 Then steinbreiteInnen = -steinbreiteInnen
             If dickeUnterbeton = 0 Then dickeUnterbeton = dickeUnterbetonDefault
             If dickeUnterbeton < 0 Then dickeUnterbeton = -dickeUnterbeton
-            If breiteRueckenstuetze = 0 Then breiteRueckenstuetze = 0.1
+            If breiteRueckenstuetze = 0 Then breiteRueckenstuetze = breiteRueckenstuetzeDefault
             If breiteRueckenstuetze < 0 Then breiteRueckenstuetze = -breiteRueckenstuetze
             If versatzRueckenstuetze = 0 Then versatzRueckenstuetze = versatzRueckenstuetzeDefault
             If versatzRueckenstuetze < 0 Then versatzRueckenstuetze = -versatzRueckenstuetze
             ' Keeps the back-support top at the curb, auftrittshoehe - versatzRueckenstuetze,
             ' above the curb bottom, auftrittshoehe - bordhoehe.
             If versatzRueckenstuetze >= bordhoehe Then versatzRueckenstuetze = bordhoehe - 0.001
-            If abtreppungRueckenstuetze = 0 Then abtreppungRueckenstuetze = 0.03
+            If abtreppungRueckenstuetze = 0 Then abtreppungRueckenstuetze = abtreppungRueckenstuetzeDefault
             If abtreppungRueckenstuetze < 0 Then abtreppungRueckenstuetze = -abtreppungRueckenstuetze
             ' Relies on versatzRueckenstuetze being clamped first, and keeps the stepped outer
             ' corner above the curb bottom as well. With defaults the limit is 0.30 - 0.11 =
@@ -579,8 +579,7 @@ Public Class KombinationBordRundungMuldeFormsteine
             shapes.Add(lnks, paramsString.Value("s2"))
 
             ' Repeats the registrations from GetInputParametersImplement with the same names
-            ' and defaults. A renamed parameter or changed default must be changed in both
-            ' places and in the fallbacks above.
+            ' and defaults. A renamed parameter must be changed in both places.
             paramsLong.Add("Side", seiteDefault)
             paramsDouble.Add("bordhoehe", bordhoeheDefault)
             paramsDouble.Add("radius", radiusDefault)

@@ -34,7 +34,7 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
         With corridorState
             Dim longParams As ParamLongCollection = .ParamsLong
             With .ParamsDouble
-                longParams.Add("Side", 0)
+                longParams.Add("Side", seiteDefault)
                 .Add("bordhoehe", bordhoeheDefault)
                 .Add("radius", radiusDefault)
                 .Add("auftrittshoehe", auftrittshoeheDefault)
@@ -111,7 +111,7 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
             Try
                 seite = .ParamsLong.Value("Side")
             Catch
-                seite = 0
+                seite = seiteDefault
             End Try
             Dim znglb As SByte = 1
             ' Side 1 mirrors every offset through znglb = −1. Any other value, including an
@@ -129,14 +129,14 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
             Try
                 radius = .ParamsDouble.Value("radius")
             Catch
-                radius = 0.03
+                radius = radiusDefault
             End Try
 
             Dim auftrittshoehe As Double
             Try
                 auftrittshoehe = .ParamsDouble.Value("auftrittshoehe")
             Catch
-                auftrittshoehe = 0.03
+                auftrittshoehe = auftrittshoeheDefault
             End Try
 
             Dim bordbreite As Double
@@ -150,28 +150,28 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
             Try
                 anzahlPflastersteine = .ParamsLong.Value("anzahlPflastersteine")
             Catch
-                anzahlPflastersteine = 5
+                anzahlPflastersteine = anzahlPflastersteineDefault
             End Try
 
             Dim pflastersteinhoehe As Double
             Try
                 pflastersteinhoehe = .ParamsDouble.Value("pflastersteinhoehe")
             Catch
-                pflastersteinhoehe = 0.1
+                pflastersteinhoehe = pflastersteinhoeheDefault
             End Try
 
             Dim muldentiefe As Double
             Try
                 muldentiefe = .ParamsDouble.Value("muldentiefe")
             Catch
-                muldentiefe = 0.03
+                muldentiefe = muldentiefeDefault
             End Try
 
             Dim pflastersteinbreite As Double
             Try
                 pflastersteinbreite = .ParamsDouble.Value("pflastersteinbreite")
             Catch
-                pflastersteinbreite = 0.1
+                pflastersteinbreite = pflastersteinbreiteDefault
             End Try
 
             Dim dickeUnterbeton As Double
@@ -185,7 +185,7 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
             Try
                 breiteRueckenstuetze = .ParamsDouble.Value("breiteRueckenstuetze")
             Catch
-                breiteRueckenstuetze = 0.1
+                breiteRueckenstuetze = breiteRueckenstuetzeDefault
             End Try
 
             Dim versatzRueckenstuetze As Double
@@ -199,7 +199,7 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
             Try
                 abtreppungRueckenstuetze = .ParamsDouble.Value("abtreppungRueckenstuetze")
             Catch
-                abtreppungRueckenstuetze = 0.03
+                abtreppungRueckenstuetze = abtreppungRueckenstuetzeDefault
             End Try
 
             Dim vorgabequerneigung As Double
@@ -213,7 +213,7 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
             Try
                 ueberhoehungsneigungVerwenden = .ParamsLong.Value("ueberhoehungsneigungVerwenden")
             Catch
-                ueberhoehungsneigungVerwenden = 0
+                ueberhoehungsneigungVerwenden = ueberhoehungsneigungVerwendenDefault
             End Try
 
             ' The slope read above is replaced by the result of Utilities.GetSlope, which is given
@@ -257,36 +257,33 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
             If bordbreite = 0 Then bordbreite = bordbreiteDefault
             If bordbreite < 0 Then bordbreite = -bordbreite
 
-            If radius = 0 Then radius = 0.03
+            If radius = 0 Then radius = radiusDefault
             If radius < 0 Then radius = -radius
             ' Radius stays at least 1 mm below kerb width and height so the rounding fits the top
             ' edge. This must run after bordbreite and bordhoehe are normalised.
             If radius >= bordbreite Then radius = bordbreite - 0.001
             If radius >= bordhoehe Then radius = bordhoehe - 0.001
 
-            If auftrittshoehe = 0 Then auftrittshoehe = 0.03
+            If auftrittshoehe = 0 Then auftrittshoehe = auftrittshoeheDefault
             If auftrittshoehe < 0 Then auftrittshoehe = -auftrittshoehe
             If auftrittshoehe > bordhoehe Then auftrittshoehe = bordhoehe
 
             If anzahlPflastersteine < 0 Then anzahlPflastersteine = -anzahlPflastersteine
             ' After the sign flip, counts of 0 and 1 are replaced by 5, not raised to 2.
-            If anzahlPflastersteine < 2 Then anzahlPflastersteine = 5
+            If anzahlPflastersteine < 2 Then anzahlPflastersteine = anzahlPflastersteineDefault
 
-            If pflastersteinhoehe = 0 Then pflastersteinhoehe = 0.1
+            If pflastersteinhoehe = 0 Then pflastersteinhoehe = pflastersteinhoeheDefault
             If pflastersteinhoehe < 0 Then pflastersteinhoehe = -pflastersteinhoehe
 
             If muldentiefe < 0 Then muldentiefe = -muldentiefe
 
-            If pflastersteinbreite = 0 Then pflastersteinbreite = 0.1
+            If pflastersteinbreite = 0 Then pflastersteinbreite = pflastersteinbreiteDefault
             If pflastersteinbreite < 0 Then pflastersteinbreite = -pflastersteinbreite
 
             If dickeUnterbeton = 0 Then dickeUnterbeton = dickeUnterbetonDefault
             If dickeUnterbeton < 0 Then dickeUnterbeton = -dickeUnterbeton
 
-            If dickeUnterbeton = 0 Then dickeUnterbeton = dickeUnterbetonDefault
-            If dickeUnterbeton < 0 Then dickeUnterbeton = -dickeUnterbeton
-
-            If breiteRueckenstuetze = 0 Then breiteRueckenstuetze = 0.1
+            If breiteRueckenstuetze = 0 Then breiteRueckenstuetze = breiteRueckenstuetzeDefault
             If breiteRueckenstuetze < 0 Then breiteRueckenstuetze = -breiteRueckenstuetze
 
             If versatzRueckenstuetze = 0 Then versatzRueckenstuetze = versatzRueckenstuetzeDefault
@@ -295,10 +292,10 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
             ' stays 1 mm below the remaining height. The second clamp relies on the first.
             If versatzRueckenstuetze >= bordhoehe Then versatzRueckenstuetze = bordhoehe - 0.001
 
-            If abtreppungRueckenstuetze = 0 Then abtreppungRueckenstuetze = 0.03
+            If abtreppungRueckenstuetze = 0 Then abtreppungRueckenstuetze = abtreppungRueckenstuetzeDefault
             If abtreppungRueckenstuetze < 0 Then abtreppungRueckenstuetze = -abtreppungRueckenstuetze
             If abtreppungRueckenstuetze >= (bordhoehe - versatzRueckenstuetze) Then abtreppungRueckenstuetze = bordhoehe - versatzRueckenstuetze - 0.001
-            Dim offsetDechante As Double
+            Dim offsetRundungsmittelpunkt As Double
 
             Dim pointsCol As PointCollection = .Points
             Dim offsetStart As Double = znglb * anzahlPflastersteine * pflastersteinbreite
@@ -350,12 +347,12 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
                     ' sin w·R = 0. Equal steps of (π − 2w)/n end at angle π − w, which is offset 0
                     ' and elevation 0; the lowest point, −muldentiefe, is at π/2.
                     winkelBogenParabel = Math.Acos(radiusBogenParabel * 0.5 / radiusBogen)
-                    Dim windelErhöhung As Double = 2 * (Math.PI / 2 - winkelBogenParabel) / anzahlPflastersteine
+                    Dim winkelErhöhung As Double = 2 * (Math.PI / 2 - winkelBogenParabel) / anzahlPflastersteine
                     offsetStart = znglb * radiusBogenParabel
                     points(0) = pointsCol.Add(offsetStart, elevationStart, "")
                     Dim i1 As Long
                     For i1 = 1 To anzahlPflastersteine
-                        winkelBogenParabel += windelErhöhung
+                        winkelBogenParabel += winkelErhöhung
                         offsetStart = znglb * (xMittelpunktBogen + Math.Cos(winkelBogenParabel) * radiusBogen)
                         elevationStart = hoeheBogenparabelRadius - Math.Sin(winkelBogenParabel) * radiusBogen
                         points(i1) = pointsCol.Add(offsetStart, elevationStart, "")
@@ -409,20 +406,20 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
             ' The rounding centre lies radius behind the kerb face line through point n+1, the
             ' bottom corner under point 0. The loop places 3n+2..3n+5 at 162°, 144°, 126° and
             ' 108°; with 3n+1 at 180° and 3n+6 at 90°, the quarter circle has five 18° segments.
-            offsetDechante = points(anzahlPflastersteine + 1).Offset + znglb * radius
+            offsetRundungsmittelpunkt = points(anzahlPflastersteine + 1).Offset + znglb * radius
             offsetStart = points(anzahlPflastersteine + 1).Offset
             elevationStart = auftrittshoehe - radius
 
             points(3 * anzahlPflastersteine + 1) = pointsCol.Add(offsetStart, elevationStart, "")
             Utilities.AddCodeToPoint(pointsCol, points(3 * anzahlPflastersteine + 1).Index, p(1))
             For i = 9 To 6 Step -1
-                offsetStart = offsetDechante + znglb * Math.Cos(i * Math.PI / 10.0) * radius
+                offsetStart = offsetRundungsmittelpunkt + znglb * Math.Cos(i * Math.PI / 10.0) * radius
                 elevationStart = auftrittshoehe - radius + Math.Sin(i * Math.PI / 10.0) * radius
 
                 points(3 * anzahlPflastersteine + 11 - i) = pointsCol.Add(offsetStart, elevationStart, "")
 
             Next i
-            offsetStart = offsetDechante
+            offsetStart = offsetRundungsmittelpunkt
             elevationStart = auftrittshoehe
 
             points(3 * anzahlPflastersteine + 6) = pointsCol.Add(offsetStart, elevationStart, "")
@@ -602,7 +599,7 @@ Public Class KombinationBordRundungMuldeRechteckpflaster
             ' one list must be made in both.
             Dim longParams As ParamLongCollection = .ParamsLong
             With .ParamsDouble
-                longParams.Add("Side", 0)
+                longParams.Add("Side", seiteDefault)
                 .Add("bordhoehe", bordhoeheDefault)
                 .Add("radius", radiusDefault)
                 .Add("auftrittshoehe", auftrittshoeheDefault)

@@ -91,8 +91,7 @@ Public Class KombinationBordRundungRinnstein
         ' Side 1 mirrors every offset by setting richtung to -1; any other value draws toward
         ' positive offsets.
         Dim richtung As SByte = 1
-        Dim richtungValue As Boolean = (seite = 1)
-        If richtungValue Then
+        If seite = 1 Then
             richtung = -1
         Else
             richtung = 1
@@ -413,114 +412,114 @@ Public Class KombinationBordRundungRinnstein
 
         'Next we create the links
         Dim links As LinkCollection = corridorState.Links
-        Dim links1(0 To 1) As Point
+        Dim linkPoints(0 To 1) As Point
         ' links2 holds 3*anzahlRinnsteine+21 links. 0..n-1 are the gutter tops, n..2n-1 the
         ' bottoms, 2n..3n the joints, 3n+1..3n+9 the curb outline and 3n+9..3n+20 the bedding
         ' outline. Link 3n+9, the curb bottom, belongs to both the curb and the bedding shape.
         Dim links2(0 To 3 * anzahlRinnsteine + 20) As Link
 
         For i = 1 To anzahlRinnsteine
-            links1(0) = points1(2 * i)
-            links1(1) = points1(2 * i - 2)
-            links2(i - 1) = links.Add(links1, "")
+            linkPoints(0) = points1(2 * i)
+            linkPoints(1) = points1(2 * i - 2)
+            links2(i - 1) = links.Add(linkPoints, "")
             Utilities.AddCodeToLink(links, links2(i - 1).Index, paramStringsValues(5))
         Next
 
         For i = 1 To anzahlRinnsteine
-            links1(0) = points1(2 * i - 1)
-            links1(1) = points1(2 * i + 1)
-            links2(i + anzahlRinnsteine - 1) = links.Add(links1, "")
+            linkPoints(0) = points1(2 * i - 1)
+            linkPoints(1) = points1(2 * i + 1)
+            links2(i + anzahlRinnsteine - 1) = links.Add(linkPoints, "")
             Utilities.AddCodeToLink(links, links2(i + anzahlRinnsteine - 1).Index, paramStringsValues(7))
         Next
 
-        links1(0) = points1(0)
-        links1(1) = points1(1)
-        links2(2 * anzahlRinnsteine) = links.Add(links1, "")
+        linkPoints(0) = points1(0)
+        linkPoints(1) = points1(1)
+        links2(2 * anzahlRinnsteine) = links.Add(linkPoints, "")
         Utilities.AddCodeToLink(links, links2(2 * anzahlRinnsteine).Index, paramStringsValues(6))
 
         ' Inner joints carry no code; only the first and last joints are coded, with l7 and l9.
         For i = 1 To anzahlRinnsteine - 1
-            links1(0) = points1(2 * i)
-            links1(1) = points1(2 * i + 1)
-            links2(2 * anzahlRinnsteine + i) = links.Add(links1, "")
+            linkPoints(0) = points1(2 * i)
+            linkPoints(1) = points1(2 * i + 1)
+            links2(2 * anzahlRinnsteine + i) = links.Add(linkPoints, "")
         Next
 
-        links1(0) = points1(2 * anzahlRinnsteine)
-        links1(1) = points1(2 * anzahlRinnsteine + 1)
-        links2(3 * anzahlRinnsteine) = links.Add(links1, "")
+        linkPoints(0) = points1(2 * anzahlRinnsteine)
+        linkPoints(1) = points1(2 * anzahlRinnsteine + 1)
+        links2(3 * anzahlRinnsteine) = links.Add(linkPoints, "")
         Utilities.AddCodeToLink(links, links2(3 * anzahlRinnsteine).Index, paramStringsValues(8))
 
-        links1(0) = points1(2 * anzahlRinnsteine + 12)
-        links1(1) = points1(2 * anzahlRinnsteine + 4)
-        links2(3 * anzahlRinnsteine + 1) = links.Add(links1, "")
+        linkPoints(0) = points1(2 * anzahlRinnsteine + 12)
+        linkPoints(1) = points1(2 * anzahlRinnsteine + 4)
+        links2(3 * anzahlRinnsteine + 1) = links.Add(linkPoints, "")
         Utilities.AddCodeToLink(links, links2(3 * anzahlRinnsteine + 1).Index, paramStringsValues(2))
 
         For i As Byte = 1 To 5
-            links1(0) = points1(2 * anzahlRinnsteine + i + 3)
-            links1(1) = points1(2 * anzahlRinnsteine + i + 4)
-            links2(3 * anzahlRinnsteine + i + 1) = links.Add(links1, "")
+            linkPoints(0) = points1(2 * anzahlRinnsteine + i + 3)
+            linkPoints(1) = points1(2 * anzahlRinnsteine + i + 4)
+            links2(3 * anzahlRinnsteine + i + 1) = links.Add(linkPoints, "")
             Utilities.AddCodeToLink(links, links2(3 * anzahlRinnsteine + i + 1).Index, paramStringsValues(1))
         Next
 
-        links1(0) = points1(2 * anzahlRinnsteine + 9)
-        links1(1) = points1(2 * anzahlRinnsteine + 10)
-        links2(3 * anzahlRinnsteine + 7) = links.Add(links1, "")
+        linkPoints(0) = points1(2 * anzahlRinnsteine + 9)
+        linkPoints(1) = points1(2 * anzahlRinnsteine + 10)
+        links2(3 * anzahlRinnsteine + 7) = links.Add(linkPoints, "")
         Utilities.AddCodeToLink(links, links2(3 * anzahlRinnsteine + 7).Index, paramStringsValues(0))
 
-        links1(0) = points1(2 * anzahlRinnsteine + 10)
-        links1(1) = points1(2 * anzahlRinnsteine + 11)
-        links2(3 * anzahlRinnsteine + 8) = links.Add(links1, "")
+        linkPoints(0) = points1(2 * anzahlRinnsteine + 10)
+        linkPoints(1) = points1(2 * anzahlRinnsteine + 11)
+        links2(3 * anzahlRinnsteine + 8) = links.Add(linkPoints, "")
 
-        links1(0) = points1(2 * anzahlRinnsteine + 11)
-        links1(1) = points1(2 * anzahlRinnsteine + 12)
-        links2(3 * anzahlRinnsteine + 9) = links.Add(links1, "")
+        linkPoints(0) = points1(2 * anzahlRinnsteine + 11)
+        linkPoints(1) = points1(2 * anzahlRinnsteine + 12)
+        links2(3 * anzahlRinnsteine + 9) = links.Add(linkPoints, "")
 
         For i As Byte = 0 To 1
             Utilities.AddCodeToLink(links, links2(3 * anzahlRinnsteine + 8 + i).Index, paramStringsValues(4 - i))
         Next
 
-        links1(0) = points1(2 * anzahlRinnsteine + 12)
-        links1(1) = points1(2 * anzahlRinnsteine + 3)
-        links2(3 * anzahlRinnsteine + 10) = links.Add(links1, "")
+        linkPoints(0) = points1(2 * anzahlRinnsteine + 12)
+        linkPoints(1) = points1(2 * anzahlRinnsteine + 3)
+        links2(3 * anzahlRinnsteine + 10) = links.Add(linkPoints, "")
 
-        links1(0) = points1(2 * anzahlRinnsteine + 3)
-        links1(1) = points1(2 * anzahlRinnsteine)
-        links2(3 * anzahlRinnsteine + 11) = links.Add(links1, "")
+        linkPoints(0) = points1(2 * anzahlRinnsteine + 3)
+        linkPoints(1) = points1(2 * anzahlRinnsteine)
+        links2(3 * anzahlRinnsteine + 11) = links.Add(linkPoints, "")
 
-        links1(0) = points1(2 * anzahlRinnsteine)
-        links1(1) = points1(2 * anzahlRinnsteine + 1)
-        links2(3 * anzahlRinnsteine + 12) = links.Add(links1, "")
+        linkPoints(0) = points1(2 * anzahlRinnsteine)
+        linkPoints(1) = points1(2 * anzahlRinnsteine + 1)
+        links2(3 * anzahlRinnsteine + 12) = links.Add(linkPoints, "")
 
-        links1(0) = points1(2 * anzahlRinnsteine + 1)
-        links1(1) = points1(1)
-        links2(3 * anzahlRinnsteine + 13) = links.Add(links1, "")
+        linkPoints(0) = points1(2 * anzahlRinnsteine + 1)
+        linkPoints(1) = points1(1)
+        links2(3 * anzahlRinnsteine + 13) = links.Add(linkPoints, "")
 
-        links1(0) = points1(1)
-        links1(1) = points1(0)
-        links2(3 * anzahlRinnsteine + 14) = links.Add(links1, "")
+        linkPoints(0) = points1(1)
+        linkPoints(1) = points1(0)
+        links2(3 * anzahlRinnsteine + 14) = links.Add(linkPoints, "")
 
-        links1(0) = points1(0)
-        links1(1) = points1(2 * anzahlRinnsteine + 2)
-        links2(3 * anzahlRinnsteine + 15) = links.Add(links1, "")
+        linkPoints(0) = points1(0)
+        linkPoints(1) = points1(2 * anzahlRinnsteine + 2)
+        links2(3 * anzahlRinnsteine + 15) = links.Add(linkPoints, "")
 
 
-        links1(0) = points1(2 * anzahlRinnsteine + 2)
-        links1(1) = points1(2 * anzahlRinnsteine + 13)
-        links2(3 * anzahlRinnsteine + 16) = links.Add(links1, "")
+        linkPoints(0) = points1(2 * anzahlRinnsteine + 2)
+        linkPoints(1) = points1(2 * anzahlRinnsteine + 13)
+        links2(3 * anzahlRinnsteine + 16) = links.Add(linkPoints, "")
 
         For i As Byte = 1 To 3
-            links1(0) = points1(2 * anzahlRinnsteine + i + 12)
-            links1(1) = points1(2 * anzahlRinnsteine + i + 13)
-            links2(3 * anzahlRinnsteine + i + 16) = links.Add(links1, "")
+            linkPoints(0) = points1(2 * anzahlRinnsteine + i + 12)
+            linkPoints(1) = points1(2 * anzahlRinnsteine + i + 13)
+            links2(3 * anzahlRinnsteine + i + 16) = links.Add(linkPoints, "")
         Next
 
         For i As Byte = 0 To 3
             Utilities.AddCodeToLink(links, links2(3 * anzahlRinnsteine + i + 16).Index, paramStringsValues(9 + i))
         Next
 
-        links1(0) = points1(2 * anzahlRinnsteine + 16)
-        links1(1) = points1(2 * anzahlRinnsteine + 11)
-        links2(3 * anzahlRinnsteine + 20) = links.Add(links1, "")
+        linkPoints(0) = points1(2 * anzahlRinnsteine + 16)
+        linkPoints(1) = points1(2 * anzahlRinnsteine + 11)
+        links2(3 * anzahlRinnsteine + 20) = links.Add(linkPoints, "")
 
         'Finally, we create the shapes
         Dim shapes As ShapeCollection = corridorState.Shapes

@@ -207,12 +207,12 @@ Public Class KombinationBordFaseRinnstein
         'Unterbeton: 2 Punkte
         'Rückenstütze: 3 Punkte
         'Rest: 7 Punkte, welche immer dieselben sind.
-        Dim nullPunkt As Point()
+        Dim allePunkte As Point()
         ' Point slots: even 0..2n are the gutter top row, odd 1..2n+1 the bottom row, 2n+2 the
         ' origin, 2n+3..2n+8 the curb, and 2n+9..2n+12 the base and back support. That makes 2n+13
         ' entries, e.g. 19 for n = 3.
-        ReDim nullPunkt(2 * anzahlRinnsteine + 12)
-        nullPunkt(2 + 2 * anzahlRinnsteine) = p0.Add(rx, ry, "")
+        ReDim allePunkte(2 * anzahlRinnsteine + 12)
+        allePunkte(2 + 2 * anzahlRinnsteine) = p0.Add(rx, ry, "")
 
         'Rechts von der Mittelachse
         If querneigungRinnstein < 0 Then
@@ -222,10 +222,10 @@ Public Class KombinationBordFaseRinnstein
             rx = seitenfaktor * Abs(querneigungRinnstein) * rinnsteinhoehe / Sqrt(1 + querneigungRinnstein ^ 2)
             ry = querneigungRinnstein * seitenfaktor * rx
         End If
-        nullPunkt(0) = p0.Add(rx, ry, "")
+        allePunkte(0) = p0.Add(rx, ry, "")
         ' p7 marks the first top point and p6 the last. p8 and p9 mark the first and last bottom
         ' points.
-        Utilities.AddCodeToPoint(p0, nullPunkt(0).Index, pnts(6))
+        Utilities.AddCodeToPoint(p0, allePunkte(0).Index, pnts(6))
         ' From here rinnsteinbreite holds the horizontal step, so each stone measures the entered
         ' width along its slope: 0.1 at slope -0.025 becomes about 0.09997. Both loops below use
         ' the reduced value.
@@ -235,9 +235,9 @@ Public Class KombinationBordFaseRinnstein
             ' seitenfaktor * rx is the distance from the axis, so the slope sign means the same on
             ' both sides: a positive value rises outward.
             ry = querneigungRinnstein * seitenfaktor * rx
-            nullPunkt(2 * i) = p0.Add(rx, ry, "")
+            allePunkte(2 * i) = p0.Add(rx, ry, "")
         Next i
-        Utilities.AddCodeToPoint(p0, nullPunkt(2 * anzahlRinnsteine).Index, pnts(5))
+        Utilities.AddCodeToPoint(p0, allePunkte(2 * anzahlRinnsteine).Index, pnts(5))
 
         'Links von der Mittelachse
         If querneigungRinnstein > 0 Then
@@ -253,71 +253,71 @@ Public Class KombinationBordFaseRinnstein
         ' top row lowered by this amount.
         rechteckBeginReferenzlinie = -rinnsteinhoehe * Sqrt(1 + querneigungRinnstein ^ 2)
         ry = querneigungRinnstein * seitenfaktor * rx + rechteckBeginReferenzlinie
-        nullPunkt(1) = p0.Add(rx, ry, "")
-        Utilities.AddCodeToPoint(p0, nullPunkt(1).Index, pnts(7))
+        allePunkte(1) = p0.Add(rx, ry, "")
+        Utilities.AddCodeToPoint(p0, allePunkte(1).Index, pnts(7))
         For i As Long = 1 To anzahlRinnsteine
             rx += seitenfaktor * rinnsteinbreite
             ry = querneigungRinnstein * seitenfaktor * rx + rechteckBeginReferenzlinie
-            nullPunkt(2 * i + 1) = p0.Add(rx, ry, "")
+            allePunkte(2 * i + 1) = p0.Add(rx, ry, "")
         Next i
-        Utilities.AddCodeToPoint(p0, nullPunkt(2 * anzahlRinnsteine + 1).Index, pnts(8))
+        Utilities.AddCodeToPoint(p0, allePunkte(2 * anzahlRinnsteine + 1).Index, pnts(8))
 
         'Bordkante
         If querneigungRinnstein > 0 Then
-            rx = nullPunkt(2 * anzahlRinnsteine + 1).Offset
+            rx = allePunkte(2 * anzahlRinnsteine + 1).Offset
         Else
-            rx = nullPunkt(2 * anzahlRinnsteine).Offset
+            rx = allePunkte(2 * anzahlRinnsteine).Offset
         End If
         ry = querneigungRinnstein * Abs(rx)
-        nullPunkt(2 * anzahlRinnsteine + 3) = p0.Add(rx, ry, "")
+        allePunkte(2 * anzahlRinnsteine + 3) = p0.Add(rx, ry, "")
         'Nullpunkt : Obere Kante Bordstein
-        ry = nullPunkt(2 * anzahlRinnsteine + 3).Elevation + auftrittshoehe - hoeheDerFase
-        nullPunkt(2 * anzahlRinnsteine + 4) = p0.Add(rx, ry, "")
+        ry = allePunkte(2 * anzahlRinnsteine + 3).Elevation + auftrittshoehe - hoeheDerFase
+        allePunkte(2 * anzahlRinnsteine + 4) = p0.Add(rx, ry, "")
         'Punkt unten nach Fase
-        rx = nullPunkt(2 * anzahlRinnsteine + 3).Offset + seitenfaktor * breiteFase
-        ry = nullPunkt(2 * anzahlRinnsteine + 3).Elevation + auftrittshoehe
-        nullPunkt(2 * anzahlRinnsteine + 5) = p0.Add(rx, ry, "")
+        rx = allePunkte(2 * anzahlRinnsteine + 3).Offset + seitenfaktor * breiteFase
+        ry = allePunkte(2 * anzahlRinnsteine + 3).Elevation + auftrittshoehe
+        allePunkte(2 * anzahlRinnsteine + 5) = p0.Add(rx, ry, "")
 
         ' p2 goes to the chamfer start (2n+4) and p1 to the chamfer top (2n+5).
         For i As Byte = 0 To 1
-            Utilities.AddCodeToPoint(p0, nullPunkt(2 * anzahlRinnsteine + 4 + i).Index, pnts(1 - i))
+            Utilities.AddCodeToPoint(p0, allePunkte(2 * anzahlRinnsteine + 4 + i).Index, pnts(1 - i))
         Next i
 
         'Punkt auf Bordbreite:
-        rx = nullPunkt(2 * anzahlRinnsteine + 3).Offset + seitenfaktor * bordbreite
-        nullPunkt(2 * anzahlRinnsteine + 6) = p0.Add(rx, ry, "")
+        rx = allePunkte(2 * anzahlRinnsteine + 3).Offset + seitenfaktor * bordbreite
+        allePunkte(2 * anzahlRinnsteine + 6) = p0.Add(rx, ry, "")
         'Punkt auf Bordhöhe:
         ry -= bordhoehe
-        nullPunkt(2 * anzahlRinnsteine + 7) = p0.Add(rx, ry, "")
+        allePunkte(2 * anzahlRinnsteine + 7) = p0.Add(rx, ry, "")
         'Punkt unten schräg:
-        rx = nullPunkt(2 * anzahlRinnsteine + 3).Offset
-        nullPunkt(2 * anzahlRinnsteine + 8) = p0.Add(rx, ry, "")
+        rx = allePunkte(2 * anzahlRinnsteine + 3).Offset
+        allePunkte(2 * anzahlRinnsteine + 8) = p0.Add(rx, ry, "")
         ' p5 goes to the back top (2n+6), p4 to the back bottom (2n+7) and p3 to the front bottom
         ' (2n+8).
         For i As Byte = 0 To 2
-            Utilities.AddCodeToPoint(p0, nullPunkt(2 * anzahlRinnsteine + 6 + i).Index, pnts(4 - i))
+            Utilities.AddCodeToPoint(p0, allePunkte(2 * anzahlRinnsteine + 6 + i).Index, pnts(4 - i))
         Next i
 
         'Punkte Unterbeton
         'Punkt weiter unten:
         rx = 0
         ry -= dickeUnterbeton
-        nullPunkt(2 * anzahlRinnsteine + 9) = p0.Add(rx, ry, "")
+        allePunkte(2 * anzahlRinnsteine + 9) = p0.Add(rx, ry, "")
         'Punkt auf Bordbreite mit Querneigung
-        rx = nullPunkt(2 * anzahlRinnsteine + 6).Offset + seitenfaktor * breiteRueckenstuetze
+        rx = allePunkte(2 * anzahlRinnsteine + 6).Offset + seitenfaktor * breiteRueckenstuetze
         ry += vorgabequerneigung * Abs(rx)
-        nullPunkt(2 * anzahlRinnsteine + 10) = p0.Add(rx, ry, "")
+        allePunkte(2 * anzahlRinnsteine + 10) = p0.Add(rx, ry, "")
         'Rückenstütze
         'Punkt schräg unten:
-        ry = nullPunkt(2 * anzahlRinnsteine + 6).Elevation - versatzRueckenstuetze - abtreppungRueckenstuetze
-        nullPunkt(2 * anzahlRinnsteine + 11) = p0.Add(rx, ry, "")
+        ry = allePunkte(2 * anzahlRinnsteine + 6).Elevation - versatzRueckenstuetze - abtreppungRueckenstuetze
+        allePunkte(2 * anzahlRinnsteine + 11) = p0.Add(rx, ry, "")
         'Punkt unten
-        rx = nullPunkt(2 * anzahlRinnsteine + 6).Offset
-        ry = nullPunkt(2 * anzahlRinnsteine + 3).Elevation + auftrittshoehe - versatzRueckenstuetze
-        nullPunkt(2 * anzahlRinnsteine + 12) = p0.Add(rx, ry, "")
+        rx = allePunkte(2 * anzahlRinnsteine + 6).Offset
+        ry = allePunkte(2 * anzahlRinnsteine + 3).Elevation + auftrittshoehe - versatzRueckenstuetze
+        allePunkte(2 * anzahlRinnsteine + 12) = p0.Add(rx, ry, "")
         ' p10..p13 go to 2n+9..2n+12 in order.
         For i As Byte = 0 To 3
-            Utilities.AddCodeToPoint(p0, nullPunkt(2 * anzahlRinnsteine + 9 + i).Index, pnts(9 + i))
+            Utilities.AddCodeToPoint(p0, allePunkte(2 * anzahlRinnsteine + 9 + i).Index, pnts(9 + i))
         Next i
         'Zu verbindende Punkte...
 
@@ -330,112 +330,112 @@ Public Class KombinationBordFaseRinnstein
         ' from the axis outward, 3n+1..3n+5 the closed curb outline, 3n+5..3n+16 the closed base
         ' outline. Slot 3n+5 belongs to both outlines. With n = 3 that is 26 links, and every slot
         ' is filled.
-        Dim Rinnstein(3 * anzahlRinnsteine + 16) As Link
+        Dim alleLinks(3 * anzahlRinnsteine + 16) As Link
         With l0
             'Die Anzahl Punkte ist anzahlRinnsteine+1. Die Seite hat keine Unterteilung in Anzahl Punkten, Bei der anderen Seite ist es diejenige von links + 2.
             'Ausserdem gibt es links noch: Mittelachse, Bordkante, Unterbeton, 6, Rückenstütze, 3
             For i As Long = 1 To anzahlRinnsteine
-                punkteRinnstein(0) = nullPunkt(2 * i)
-                punkteRinnstein(1) = nullPunkt(2 * i - 2)
-                Rinnstein(i - 1) = .Add(punkteRinnstein, "")
+                punkteRinnstein(0) = allePunkte(2 * i)
+                punkteRinnstein(1) = allePunkte(2 * i - 2)
+                alleLinks(i - 1) = .Add(punkteRinnstein, "")
                 ' Gutter tops carry l6 and bottoms l8. The axis end wall carries l7 and the outer
                 ' end wall l9, while the joints between stones carry no code.
-                Utilities.AddCodeToLink(l0, Rinnstein(i - 1).Index, links(5)) 'Punkte von Punkte i-1 bis Punkt i
+                Utilities.AddCodeToLink(l0, alleLinks(i - 1).Index, links(5)) 'Punkte von Punkte i-1 bis Punkt i
 
             Next i
             For i As Long = 1 To anzahlRinnsteine
-                punkteRinnstein(0) = nullPunkt(2 * i - 1)
-                punkteRinnstein(1) = nullPunkt(2 * i + 1)
-                Rinnstein(i + anzahlRinnsteine - 1) = .Add(punkteRinnstein, "")
-                Utilities.AddCodeToLink(l0, Rinnstein(i + anzahlRinnsteine - 1).Index, links(7)) 'Punkte von Punkte i-1 bis Punkt i
+                punkteRinnstein(0) = allePunkte(2 * i - 1)
+                punkteRinnstein(1) = allePunkte(2 * i + 1)
+                alleLinks(i + anzahlRinnsteine - 1) = .Add(punkteRinnstein, "")
+                Utilities.AddCodeToLink(l0, alleLinks(i + anzahlRinnsteine - 1).Index, links(7)) 'Punkte von Punkte i-1 bis Punkt i
             Next i
             'Setzt eine Verbindung zur Mittelachse:
-            punkteRinnstein(0) = nullPunkt(0)
-            punkteRinnstein(1) = nullPunkt(1)
-            Rinnstein(2 * anzahlRinnsteine) = .Add(punkteRinnstein, "")
-            Utilities.AddCodeToLink(l0, Rinnstein(2 * anzahlRinnsteine).Index, links(6))
+            punkteRinnstein(0) = allePunkte(0)
+            punkteRinnstein(1) = allePunkte(1)
+            alleLinks(2 * anzahlRinnsteine) = .Add(punkteRinnstein, "")
+            Utilities.AddCodeToLink(l0, alleLinks(2 * anzahlRinnsteine).Index, links(6))
             'Achse von Rinnstein mit Punkten anfangend bei 0
             For i As Long = 1 To anzahlRinnsteine - 1
-                punkteRinnstein(0) = nullPunkt(2 * i)
-                punkteRinnstein(1) = nullPunkt(2 * i + 1)
-                Rinnstein(2 * anzahlRinnsteine + i) = .Add(punkteRinnstein, "")
+                punkteRinnstein(0) = allePunkte(2 * i)
+                punkteRinnstein(1) = allePunkte(2 * i + 1)
+                alleLinks(2 * anzahlRinnsteine + i) = .Add(punkteRinnstein, "")
             Next i
             'Verbindung zur Fase:
-            punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine)
-            punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine + 1)
-            Rinnstein(3 * anzahlRinnsteine) = .Add(punkteRinnstein, "")
-            Utilities.AddCodeToLink(l0, Rinnstein(3 * anzahlRinnsteine).Index, links(8))
+            punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine)
+            punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine + 1)
+            alleLinks(3 * anzahlRinnsteine) = .Add(punkteRinnstein, "")
+            Utilities.AddCodeToLink(l0, alleLinks(3 * anzahlRinnsteine).Index, links(8))
             'Verbindung zum Bord
-            punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine + 8)
-            punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine + 4)
-            Rinnstein(3 * anzahlRinnsteine + 1) = .Add(punkteRinnstein, "")
+            punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine + 8)
+            punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine + 4)
+            alleLinks(3 * anzahlRinnsteine + 1) = .Add(punkteRinnstein, "")
             'Verbindung Fase nach unten
-            punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine + 4)
-            punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine + 5)
-            Rinnstein(3 * anzahlRinnsteine + 2) = .Add(punkteRinnstein, "")
+            punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine + 4)
+            punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine + 5)
+            alleLinks(3 * anzahlRinnsteine + 2) = .Add(punkteRinnstein, "")
             'Verbindung Bordbreite
-            punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine + 5)
-            punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine + 6)
-            Rinnstein(3 * anzahlRinnsteine + 3) = .Add(punkteRinnstein, "")
+            punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine + 5)
+            punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine + 6)
+            alleLinks(3 * anzahlRinnsteine + 3) = .Add(punkteRinnstein, "")
             ' l3 goes to the curb front face, l2 to the chamfer and l1 to the curb top.
             For i As Byte = 1 To 3
-                Utilities.AddCodeToLink(l0, Rinnstein(3 * anzahlRinnsteine + i).Index, links(3 - i))
+                Utilities.AddCodeToLink(l0, alleLinks(3 * anzahlRinnsteine + i).Index, links(3 - i))
             Next i
             'Bordbreite nach unten
-            punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine + 6)
-            punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine + 7)
-            Rinnstein(3 * anzahlRinnsteine + 4) = .Add(punkteRinnstein, "")
-            punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine + 7)
-            punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine + 8)
-            Rinnstein(3 * anzahlRinnsteine + 5) = .Add(punkteRinnstein, "")
+            punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine + 6)
+            punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine + 7)
+            alleLinks(3 * anzahlRinnsteine + 4) = .Add(punkteRinnstein, "")
+            punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine + 7)
+            punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine + 8)
+            alleLinks(3 * anzahlRinnsteine + 5) = .Add(punkteRinnstein, "")
             ' l5 goes to the curb back and l4 to the curb bottom.
             For i As Byte = 0 To 1
-                Utilities.AddCodeToLink(l0, Rinnstein(3 * anzahlRinnsteine + 4 + i).Index, links(4 - i))
+                Utilities.AddCodeToLink(l0, alleLinks(3 * anzahlRinnsteine + 4 + i).Index, links(4 - i))
             Next i
             'Verbindung von unterer Kante Fase zur Rückenstütze oben
-            punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine + 8)
-            punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine + 3)
-            Rinnstein(3 * anzahlRinnsteine + 6) = .Add(punkteRinnstein, "")
+            punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine + 8)
+            punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine + 3)
+            alleLinks(3 * anzahlRinnsteine + 6) = .Add(punkteRinnstein, "")
             'Rückenstütze hoch zur Abtreppung
-            punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine + 3)
-            punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine)
+            punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine + 3)
+            punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine)
             ' Runs from the curb foot to the last top gutter point. When querneigungRinnstein is
             ' zero or below, both points coincide and this link has zero length.
-            Rinnstein(3 * anzahlRinnsteine + 7) = .Add(punkteRinnstein, "")
+            alleLinks(3 * anzahlRinnsteine + 7) = .Add(punkteRinnstein, "")
             'Parallele Seite: Oberkante Rinnstein
-            punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine)
-            punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine + 1)
+            punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine)
+            punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine + 1)
             ' These links trace the stones' outer end, bottom and inner end again as part of the
             ' base outline, apart from the links used by the stone shapes.
-            Rinnstein(3 * anzahlRinnsteine + 8) = .Add(punkteRinnstein, "")
-            punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine + 1)
-            punkteRinnstein(1) = nullPunkt(1)
-            Rinnstein(3 * anzahlRinnsteine + 9) = .Add(punkteRinnstein, "")
-            punkteRinnstein(0) = nullPunkt(1)
-            punkteRinnstein(1) = nullPunkt(0)
-            Rinnstein(3 * anzahlRinnsteine + 10) = .Add(punkteRinnstein, "")
-            punkteRinnstein(0) = nullPunkt(0)
-            punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine + 2)
-            Rinnstein(3 * anzahlRinnsteine + 11) = .Add(punkteRinnstein, "")
-            punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine + 2)
-            punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine + 9)
-            Rinnstein(3 * anzahlRinnsteine + 12) = .Add(punkteRinnstein, "")
+            alleLinks(3 * anzahlRinnsteine + 8) = .Add(punkteRinnstein, "")
+            punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine + 1)
+            punkteRinnstein(1) = allePunkte(1)
+            alleLinks(3 * anzahlRinnsteine + 9) = .Add(punkteRinnstein, "")
+            punkteRinnstein(0) = allePunkte(1)
+            punkteRinnstein(1) = allePunkte(0)
+            alleLinks(3 * anzahlRinnsteine + 10) = .Add(punkteRinnstein, "")
+            punkteRinnstein(0) = allePunkte(0)
+            punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine + 2)
+            alleLinks(3 * anzahlRinnsteine + 11) = .Add(punkteRinnstein, "")
+            punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine + 2)
+            punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine + 9)
+            alleLinks(3 * anzahlRinnsteine + 12) = .Add(punkteRinnstein, "")
             'Unterbeton nach oben
             For i As Byte = 1 To 3
-                punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine + i + 8)
-                punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine + i + 9)
-                Rinnstein(3 * anzahlRinnsteine + i + 12) = .Add(punkteRinnstein, "")
+                punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine + i + 8)
+                punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine + i + 9)
+                alleLinks(3 * anzahlRinnsteine + i + 12) = .Add(punkteRinnstein, "")
             Next i
             'Unterbeton hinten Oberkante:
             For i As Byte = 0 To 3
                 ' l10..l13 go to the base's axis wall, its bottom, the outer face of the back
                 ' support and its step.
-                Utilities.AddCodeToLink(l0, Rinnstein(3 * anzahlRinnsteine + 12 + i).Index, links(9 + i))
+                Utilities.AddCodeToLink(l0, alleLinks(3 * anzahlRinnsteine + 12 + i).Index, links(9 + i))
             Next i
-            punkteRinnstein(0) = nullPunkt(2 * anzahlRinnsteine + 12)
-            punkteRinnstein(1) = nullPunkt(2 * anzahlRinnsteine + 7)
+            punkteRinnstein(0) = allePunkte(2 * anzahlRinnsteine + 12)
+            punkteRinnstein(1) = allePunkte(2 * anzahlRinnsteine + 7)
             ' Closes the base outline back at the curb back bottom (2n+7).
-            Rinnstein(3 * anzahlRinnsteine + 16) = .Add(punkteRinnstein, "")
+            alleLinks(3 * anzahlRinnsteine + 16) = .Add(punkteRinnstein, "")
         End With
 
         s0 = corridorState.Shapes
@@ -445,24 +445,24 @@ Public Class KombinationBordFaseRinnstein
         ' (2n+i). This works only because the end walls fill one unbroken run of slots from 2n to
         ' 3n, so inserting a link there shifts every shape.
         For i As Long = 1 To anzahlRinnsteine
-            rinnsteineLinien(0) = Rinnstein(i - 1)
-            rinnsteineLinien(1) = Rinnstein(i + 2 * anzahlRinnsteine - 1)
-            rinnsteineLinien(2) = Rinnstein(i + anzahlRinnsteine - 1)
-            rinnsteineLinien(3) = Rinnstein(i + 2 * anzahlRinnsteine)
+            rinnsteineLinien(0) = alleLinks(i - 1)
+            rinnsteineLinien(1) = alleLinks(i + 2 * anzahlRinnsteine - 1)
+            rinnsteineLinien(2) = alleLinks(i + anzahlRinnsteine - 1)
+            rinnsteineLinien(3) = alleLinks(i + 2 * anzahlRinnsteine)
 
             s0.Add(rinnsteineLinien, oParamsString.Value("s3"))
         Next i
         'Linie machen für Bordstein (ohne Fase)
         Dim bordsteinLinien(4) As Link
         For i As Byte = 0 To 4
-            bordsteinLinien(i) = Rinnstein(3 * anzahlRinnsteine + 1 + i)
+            bordsteinLinien(i) = alleLinks(3 * anzahlRinnsteine + 1 + i)
         Next i
         ' The curb shape takes slots 3n+1..3n+5 and the base takes twelve slots starting at 3n+5,
         ' so the curb bottom link is shared by both shapes.
         s0.Add(bordsteinLinien, oParamsString.Value("s1"))
         Dim unterbetonLinien(11) As Link
         For i As Byte = 0 To 11
-            unterbetonLinien(i) = Rinnstein(3 * anzahlRinnsteine + 5 + i)
+            unterbetonLinien(i) = alleLinks(3 * anzahlRinnsteine + 5 + i)
         Next i
         s0.Add(unterbetonLinien, oParamsString.Value("s2"))
 

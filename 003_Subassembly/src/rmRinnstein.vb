@@ -334,14 +334,14 @@ Public Class rmRinnstein
         Dim p(1) As Autodesk.Civil.DatabaseServices.Point
         ' Link layout: 0..n-1 top edges, n..2n-1 bottom edges, 2n inner side, 2n+1..3n-1 joints,
         ' 3n outer side, 3n+1..3n+8 the bedding outline. The shape loops rely on this order.
-        Dim linksIndex(3 * anzahlRinnsteine + 8) As Autodesk.Civil.DatabaseServices.Link
+        Dim links(3 * anzahlRinnsteine + 8) As Autodesk.Civil.DatabaseServices.Link
 
         'Schrägflächen oberer RS
         For i As Long = 1 To anzahlRinnsteine
             p(0) = points(2 * i)
             p(1) = points((2 * i) - 2)
-            linksIndex(i - 1) = lk.Add(p, "")
-            Utilities.AddCodeToLink(lk, linksIndex(i - 1).Index, codeLinks(0))
+            links(i - 1) = lk.Add(p, "")
+            Utilities.AddCodeToLink(lk, links(i - 1).Index, codeLinks(0))
         Next
 
         'Seitenflächen RS
@@ -349,66 +349,66 @@ Public Class rmRinnstein
             ' Joins consecutive bottom-row points, so these are the stones' lower edges.
             p(0) = points((2 * i) - 1)
             p(1) = points((2 * i) + 1)
-            linksIndex(i + anzahlRinnsteine - 1) = lk.Add(p, "")
-            Utilities.AddCodeToLink(lk, linksIndex(i + anzahlRinnsteine - 1).Index, codeLinks(2))
+            links(i + anzahlRinnsteine - 1) = lk.Add(p, "")
+            Utilities.AddCodeToLink(lk, links(i + anzahlRinnsteine - 1).Index, codeLinks(2))
         Next
 
         'Oberseite oberer RS
         p(0) = points(0)
         p(1) = points(1)
-        linksIndex(2 * anzahlRinnsteine) = lk.Add(p, "")
-        Utilities.AddCodeToLink(lk, linksIndex(2 * anzahlRinnsteine).Index, codeLinks(1))
+        links(2 * anzahlRinnsteine) = lk.Add(p, "")
+        Utilities.AddCodeToLink(lk, links(2 * anzahlRinnsteine).Index, codeLinks(1))
 
         ' Oberseiten RS
         For i As Long = 1 To (anzahlRinnsteine - 1)
             p(0) = points(2 * i)
             p(1) = points((2 * i) + 1)
-            linksIndex(2 * anzahlRinnsteine + i) = lk.Add(p, "")
+            links(2 * anzahlRinnsteine + i) = lk.Add(p, "")
         Next
 
         'Oberseite unterer RS
         p(0) = points(2 * anzahlRinnsteine)
         p(1) = points((2 * anzahlRinnsteine) + 1)
-        linksIndex(3 * anzahlRinnsteine) = lk.Add(p, "")
-        Utilities.AddCodeToLink(lk, linksIndex(3 * anzahlRinnsteine).Index, codeLinks(3))
+        links(3 * anzahlRinnsteine) = lk.Add(p, "")
+        Utilities.AddCodeToLink(lk, links(3 * anzahlRinnsteine).Index, codeLinks(3))
 
         p(0) = points(0)
         p(1) = points(2 + 2 * anzahlRinnsteine)
-        linksIndex(3 * anzahlRinnsteine + 1) = lk.Add(p, "")
+        links(3 * anzahlRinnsteine + 1) = lk.Add(p, "")
 
         p(0) = points(2 + 2 * anzahlRinnsteine)
         p(1) = points(3 + 2 * anzahlRinnsteine)
-        linksIndex(3 * anzahlRinnsteine + 2) = lk.Add(p, "")
+        links(3 * anzahlRinnsteine + 2) = lk.Add(p, "")
 
         p(0) = points(3 + 2 * anzahlRinnsteine)
         p(1) = points(4 + 2 * anzahlRinnsteine)
-        linksIndex(3 * anzahlRinnsteine + 3) = lk.Add(p, "")
+        links(3 * anzahlRinnsteine + 3) = lk.Add(p, "")
 
         p(0) = points(4 + 2 * anzahlRinnsteine)
         p(1) = points(5 + 2 * anzahlRinnsteine)
-        linksIndex(3 * anzahlRinnsteine + 4) = lk.Add(p, "")
+        links(3 * anzahlRinnsteine + 4) = lk.Add(p, "")
 
         ' Links 3n+2..3n+4 (origin to bedding bottom, bedding bottom, bedding bottom to top line)
         ' take codes l5..l7.
         For i As Byte = 2 To 4
-            Utilities.AddCodeToLink(lk, linksIndex(3 * anzahlRinnsteine + i).Index, codeLinks(i + 2))
+            Utilities.AddCodeToLink(lk, links(3 * anzahlRinnsteine + i).Index, codeLinks(i + 2))
         Next
 
         p(0) = points(5 + 2 * anzahlRinnsteine)
         p(1) = points(2 * anzahlRinnsteine)
-        linksIndex(3 * anzahlRinnsteine + 5) = lk.Add(p, "")
+        links(3 * anzahlRinnsteine + 5) = lk.Add(p, "")
 
         p(0) = points(2 * anzahlRinnsteine)
         p(1) = points(1 + 2 * anzahlRinnsteine)
-        linksIndex(3 * anzahlRinnsteine + 6) = lk.Add(p, "")
+        links(3 * anzahlRinnsteine + 6) = lk.Add(p, "")
 
         p(0) = points(1 + 2 * anzahlRinnsteine)
         p(1) = points(1)
-        linksIndex(3 * anzahlRinnsteine + 7) = lk.Add(p, "")
+        links(3 * anzahlRinnsteine + 7) = lk.Add(p, "")
 
         p(0) = points(1)
         p(1) = points(0)
-        linksIndex(3 * anzahlRinnsteine + 8) = lk.Add(p, "")
+        links(3 * anzahlRinnsteine + 8) = lk.Add(p, "")
 
         'Flächen erzeugen
         Dim shp As Autodesk.Civil.DatabaseServices.ShapeCollection
@@ -421,10 +421,10 @@ Public Class rmRinnstein
         ' the inner side and first joint for i=1, and the last joint and outer side for i=n, so
         ' neighbouring stones share a joint link.
         For i As Long = 1 To anzahlRinnsteine ' Rinnsteine
-            linkshape(0) = linksIndex(i - 1)
-            linkshape(1) = linksIndex((i + 2 * anzahlRinnsteine) - 1)
-            linkshape(2) = linksIndex((i + anzahlRinnsteine) - 1)
-            linkshape(3) = linksIndex(i + 2 * anzahlRinnsteine)
+            linkshape(0) = links(i - 1)
+            linkshape(1) = links((i + 2 * anzahlRinnsteine) - 1)
+            linkshape(2) = links((i + anzahlRinnsteine) - 1)
+            linkshape(3) = links(i + 2 * anzahlRinnsteine)
             shp.Add(linkshape, pString.Value("s1"))
         Next
 
@@ -433,7 +433,7 @@ Public Class rmRinnstein
         ' The eight bedding links form one closed loop: 0, origin, bottom, outer bottom, 2n+5, 2n,
         ' 2n+1, 1, back to 0.
         For i As Long = 0 To 7 ' Unterbeton
-            linkshape(i) = linksIndex(3 * anzahlRinnsteine + (i + 1))
+            linkshape(i) = links(3 * anzahlRinnsteine + (i + 1))
         Next
         shp.Add(linkshape, pString.Value("s2"))
 
